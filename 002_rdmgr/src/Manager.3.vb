@@ -491,6 +491,171 @@ Partial Public Class Manager
 
     End Function
 
+    ''' <summary>
+    ''' Adds the four roots in the fixed order the other handlers index: 0 computer, 1 latest
+    ''' search, 2 favourites, 3 external programs.
+    ''' </summary>
+    Private Sub InitTree()
+
+        Dim tvNodeComputer As TreeNode = TreeView.Nodes.Add(My.Computer.Name)
+        tvNodeComputer.Tag = New cTreeComputer(My.Computer.Name)
+        tvNodeComputer.ImageIndex = TvImg.COMPUTER
+        tvNodeComputer.SelectedImageIndex = TvImg.COMPUTER
+
+        g_tvNodeQueryRootTemp = TreeView.Nodes.Add("最新の検索")
+        g_tvNodeQueryRootTemp.Tag = New cTreeQueryRoot(g_tvNodeQueryRootTemp.Text)
+        g_tvNodeQueryRootTemp.ImageIndex = TvImg.QUERYROOT
+        g_tvNodeQueryRootTemp.SelectedImageIndex = TvImg.QUERYROOT
+
+        g_tvNodeQueryRoot = TreeView.Nodes.Add("お気に入りの検索")
+        g_tvNodeQueryRoot.Tag = New cTreeQueryRoot(g_tvNodeQueryRoot.Text)
+        g_tvNodeQueryRoot.ImageIndex = TvImg.FAVORITROOT
+        g_tvNodeQueryRoot.SelectedImageIndex = TvImg.FAVORITROOT
+
+        g_tvNodeExtProgRoot = TreeView.Nodes.Add("外部プログラム")
+        g_tvNodeExtProgRoot.Tag = New cTreeExtProgRoot(g_tvNodeExtProgRoot.Text)
+        g_tvNodeExtProgRoot.ImageIndex = TvImg.EXT_PROGRAM
+        g_tvNodeExtProgRoot.SelectedImageIndex = TvImg.EXT_PROGRAM
+
+    End Sub
+
+    ''' <summary>
+    ''' Returns the first drive whose volume name sorts after the new one, or Nothing to append.
+    ''' </summary>
+    Private Function SearchTvNodeDriveInsertPos(ByVal treeDrive As cTreeDrive, ByVal tvNodeParent As TreeNode) As TreeNode
+
+        For Each tvNodeChild As TreeNode In tvNodeParent.Nodes
+            Dim treeDriveChild As cTreeDrive = DirectCast(tvNodeChild.Tag, cTreeDrive)
+            If String.Compare(treeDriveChild.VolumeName, treeDrive.VolumeName, StringComparison.CurrentCultureIgnoreCase) > 0 Then
+                Return tvNodeChild
+            End If
+        Next
+        Return Nothing
+
+    End Function
+
+    ''' <summary>
+    ''' Returns the first folder whose name sorts after the new one, or Nothing to append.
+    ''' </summary>
+    Private Function SearchTvNodeFolderInsertPos(ByVal treeFolder As cTreeFolder, ByVal tvNodeParent As TreeNode) As TreeNode
+
+        For Each tvNodeChild As TreeNode In tvNodeParent.Nodes
+            Dim treeFolderChild As cTreeFolder = DirectCast(tvNodeChild.Tag, cTreeFolder)
+            If String.Compare(treeFolderChild.FolderName, treeFolder.FolderName, StringComparison.CurrentCultureIgnoreCase) > 0 Then
+                Return tvNodeChild
+            End If
+        Next
+        Return Nothing
+
+    End Function
+
+    ''' <summary>
+    ''' Total size of the files in this folder node and in every folder under it.
+    ''' </summary>
+    Private Function SumFileSizeInFolder(ByVal tvNodeFolder As TreeNode) As Long
+
+        Dim nAmount As Long = 0
+        For Each treeFile As cTreeFile In DirectCast(tvNodeFolder.Tag, cTreeFolder).ListFiles
+            nAmount += treeFile.FileSize
+        Next
+        For Each tvNodeChild As TreeNode In tvNodeFolder.Nodes
+            nAmount += SumFileSizeInFolder(tvNodeChild)
+        Next
+        Return nAmount
+
+    End Function
+
+    ''' <summary>
+    ''' Sets a drive node's image with the precedence AddLvItem uses: ExcludeQuery over Broken over
+    ''' the drive type.
+    ''' </summary>
+    Private Sub SetDriveIcon(ByVal tvNodeDrive As TreeNode)
+
+        Dim treeDrive As cTreeDrive = DirectCast(tvNodeDrive.Tag, cTreeDrive)
+        Dim nImage As Integer = TvImg.HDD
+        Select Case treeDrive.DriveType
+            Case 5
+                nImage = TvImg.CD
+            Case 2
+                nImage = TvImg.FD
+        End Select
+        If treeDrive.Broken Then
+            nImage = TvImg.HDD_BROKEN
+        End If
+        If treeDrive.ExcludeQuery Then
+            nImage = TvImg.EXCLUDE_QUERY
+        End If
+        tvNodeDrive.ImageIndex = nImage
+        tvNodeDrive.SelectedImageIndex = nImage
+
+    End Sub
+
+    ''' <summary>
+    ''' Scans an attached drive into a new drive node under the computer node. Returns Nothing when
+    ''' the drive can't be read.
+    ''' </summary>
+    Private Function MakeSnapshot(ByVal directoryInfo As DirectoryInfo, ByVal tvNodeComputer As TreeNode) As TreeNode
+
+        Dim treeDrive As New cTreeDrive(directoryInfo.Root.FullName.Substring(0, 2))
+        If treeDrive.Err Then
+            Return Nothing
+        End If
+
+        Dim Value_String As String = treeDrive.VolumeName & " (" & treeDrive.DriveLetter & ") - "
+        Value_String = Value_String & Format(treeDrive.FreeSpace / 1024 ^ 3, "#,##0.00") & "GB"
+        Dim tvNode As New TreeNode(Value_String)
+        tvNode.Tag = treeDrive
+
+        Try
+            MakeSnapshotFolder(directoryInfo, tvNode, treeDrive.ListFiles)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+
+        Dim tvNodeInsertPosition As TreeNode = SearchTvNodeDriveInsertPos(treeDrive, tvNodeComputer)
+        If tvNodeInsertPosition Is Nothing Then
+            tvNodeComputer.Nodes.Add(tvNode)
+        Else
+            tvNodeComputer.Nodes.Insert(tvNodeInsertPosition.Index, tvNode)
+        End If
+        SetDriveIcon(tvNode)
+
+        Return tvNode
+
+    End Function
+
+    ''' <summary>
+    ''' Adds the files of one folder to listFiles and each sub-folder as a node under tvNodeParent.
+    ''' A sub-folder that can't be read is passed over; this folder's own failure is thrown.
+    ''' </summary>
+    Private Sub MakeSnapshotFolder(ByVal directoryInfo As DirectoryInfo, ByVal tvNodeParent As TreeNode, ByVal listFiles As List(Of cTreeFile))
+
+        For Each fileInfo As FileInfo In directoryInfo.GetFiles()
+            listFiles.Add(New cTreeFile(fileInfo))
+        Next
+
+        For Each directoryInfoSub As DirectoryInfo In directoryInfo.GetDirectories()
+            Dim treeFolder As New cTreeFolder(directoryInfoSub)
+            Dim tvNode As New TreeNode(treeFolder.FolderName)
+            tvNode.Tag = treeFolder
+            Try
+                MakeSnapshotFolder(directoryInfoSub, tvNode, treeFolder.ListFiles)
+            Catch ex As Exception
+                Continue For
+            End Try
+            treeFolder.FolderAmount = SumFileSizeInFolder(tvNode)
+
+            Dim tvNodeInsertPosition As TreeNode = SearchTvNodeFolderInsertPos(treeFolder, tvNodeParent)
+            If tvNodeInsertPosition Is Nothing Then
+                tvNodeParent.Nodes.Add(tvNode)
+            Else
+                tvNodeParent.Nodes.Insert(tvNodeInsertPosition.Index, tvNode)
+            End If
+            My.Application.DoEvents()
+        Next
+
+    End Sub
+
     Private Sub TvToolStripMenuItemDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TvToolStripMenuItemDel.Click
         If MsgBox("削除しますが、よろしいですか？", MsgBoxStyle.OkCancel + MsgBoxStyle.Question, "登録ドライブの削除") = MsgBoxResult.Cancel Then
             Exit Sub

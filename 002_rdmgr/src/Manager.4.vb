@@ -549,6 +549,22 @@ Partial Public Class Manager
     End Sub
 
     ''' <summary>
+    ''' Records a press on the list as TreeView_MouseDown does; ListView_MouseUp opens the context
+    ''' menus after a right press.
+    ''' </summary>
+    Private Sub ListView_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListView.MouseDown
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
+            g_bIsMouseDownRight = True
+        Else
+            g_bIsMouseDownRight = False
+            If e.Button = System.Windows.Forms.MouseButtons.Left Then
+                g_bIsMouseDownLeft = True
+                g_mouseDownPoint = New Point(e.X, e.Y)
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
     ''' リストビューのマウスアップイベント
     ''' </summary>
     ''' <param name="sender">イベントソース</param>

@@ -299,7 +299,8 @@ EXIST_QUERY_WORD:
 
     End Function
 
-    Private Sub btnSizeCompaire_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnSizeCompaire_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+        Handles btnSizeCompaire.Click
 
         If Me.TreeView.SelectedNode Is Nothing Then
             Me.ToolStripStatusLabel1.Text = "ツリーノードが選択されていません"
@@ -819,7 +820,8 @@ EXIST_QUERY_WORD:
 
 #End Region
 
-    Private Sub SelectAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SelectAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+        Handles SelectAllToolStripMenuItem.Click
 
         For Each LvItem As ListViewItem In Me.ListView.Items
             LvItem.Selected = True
@@ -828,7 +830,8 @@ EXIST_QUERY_WORD:
 
     End Sub
 
-    Private Sub ToolStripMenuItemOptions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToolStripMenuItemOptions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+        Handles ToolStripMenuItemOptions.Click
 
         Dim dlg As frmEnvironmentDlg = New frmEnvironmentDlg
         If dlg.ShowDialog(Me) = DialogResult.OK Then
@@ -846,7 +849,8 @@ EXIST_QUERY_WORD:
 
     End Sub
 
-    Private Sub ContentsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ContentsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+        Handles ContentsToolStripMenuItem.Click
 
         Try
             Process.Start(SOFTLAB_URL)

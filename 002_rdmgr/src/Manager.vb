@@ -110,6 +110,102 @@ Partial Public Class Manager
         End Get
     End Property
 
+    ''' <summary>
+    ''' The catalogue file: rdmgr\rdmgr.xml under the user's application data folder.
+    ''' </summary>
+    Friend Shared ReadOnly Property CatalogFileName() As String
+        Get
+            Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "rdmgr", "rdmgr.xml")
+        End Get
+    End Property
+
+    Private Sub Manager_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+
+        ' One column set per list type, in the order the AddLvItem overloads fill the columns.
+        g_ListViewStatusDrives = MakeListViewStatus(New String() {"ボリューム名", "ドライブ", "容量", "空き容量", "シリアル番号"}, -1)
+        g_ListViewStatusFoldersAndFiles = MakeListViewStatus(New String() {"名前", "サイズ", "更新日時"}, 1)
+        g_ListViewStatusQueryFolder = MakeListViewStatus(New String() {"フォルダ名", "検索文字列の数"}, -1)
+        g_ListViewStatusQueries = MakeListViewStatus(New String() {"検索文字列", "件数", "検索日時"}, -1)
+        g_ListViewStatusQueryItems = MakeListViewStatus(New String() {"名前", "ボリューム名", "ドライブ", "パス", "サイズ", "更新日時"}, 4)
+        g_ListViewStatusPrograms = MakeListViewStatus(New String() {"名前", "検索フォルダ", "プログラム"}, -1)
+
+        g_bUseIconImage = My.Settings.DisplayAssociateICON
+
+        If File.Exists(CatalogFileName) Then
+            LoadCatalog(CatalogFileName)
+        Else
+            InitTree()
+            TreeView.SelectedNode = TreeView.Nodes(0)
+            DisplayDrives(TreeView.Nodes(0))
+        End If
+
+        LoadPlugins()
+
+        Build_AddDrivesMenu()
+        AddHandler Application.Idle, AddressOf Application_Idle
+
+    End Sub
+
+    Private Sub Manager_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+
+        If g_bUpdate Then
+            Directory.CreateDirectory(Path.GetDirectoryName(CatalogFileName))
+            SaveCatalog(CatalogFileName)
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Builds a column set: one header per name, all compared as text but nNumericColumn (-1 for
+    ''' none), which is right-aligned and compared as a number.
+    ''' </summary>
+    Private Function MakeListViewStatus(ByVal strHeaders() As String, ByVal nNumericColumn As Integer) As cListViewStatus
+
+        Dim ListViewStatus As New cListViewStatus
+        For i As Integer = 0 To strHeaders.Length - 1
+            Dim Header As New ColumnHeader
+            Header.Text = strHeaders(i)
+            Header.Width = 120
+            If i = nNumericColumn Then
+                Header.TextAlign = HorizontalAlignment.Right
+                ListViewStatus.m_listColumnType.Add(ListViewSortConst.LV_COMPARER_NUMERIC)
+            Else
+                ListViewStatus.m_listColumnType.Add(ListViewSortConst.LV_COMPARER_STRING)
+            End If
+            ListViewStatus.m_listColumnHeader.Add(Header)
+        Next
+        Return ListViewStatus
+
+    End Function
+
+    ''' <summary>
+    ''' Creates each public class with a parameterless constructor that implements IPlugin from the
+    ''' DLLs in the plugins folder beside rdmgr.exe, hands it this window as its host and lists it.
+    ''' </summary>
+    Private Sub LoadPlugins()
+
+        Dim listPlugins As New List(Of IPlugin)
+        Dim strPluginFolder As String = Path.Combine(Path.GetDirectoryName(GetType(Manager).Assembly.Location), "plugins")
+
+        If Directory.Exists(strPluginFolder) Then
+            For Each strDll As String In Directory.GetFiles(strPluginFolder, "*.dll")
+                For Each typePlugin As Type In System.Reflection.Assembly.LoadFrom(strDll).GetExportedTypes()
+                    If typePlugin.IsClass AndAlso Not typePlugin.IsAbstract AndAlso GetType(IPlugin).IsAssignableFrom(typePlugin) _
+                        AndAlso typePlugin.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
+                        Dim plugin As IPlugin = CType(Activator.CreateInstance(typePlugin), IPlugin)
+                        plugin.Host = Me
+                        listPlugins.Add(plugin)
+                        cbxPrograms.Items.Add(plugin.Name)
+                    End If
+                Next
+            Next
+        End If
+        If cbxPrograms.Items.Count > 0 Then cbxPrograms.SelectedIndex = 0
+
+        plugins = listPlugins.ToArray()
+
+    End Sub
+
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         Select Case m.Msg
             ' &H219 is WM_DEVICECHANGE. WParam &H8000 is DBT_DEVICEARRIVAL and &H8004 is
@@ -154,6 +250,13 @@ Partial Public Class Manager
     End Function
 
 
+    Private Declare Auto Function GetDriveType Lib "kernel32" (ByVal nDrive As String) As Integer
+    Private Declare Auto Function GetVolumeInformation Lib "kernel32" (ByVal lpRootPathName As String, _
+        ByVal lpVolumeNameBuffer As StringBuilder, ByVal nVolumeNameSize As Integer, _
+        ByRef lpVolumeSerialNumber As Integer, ByRef lpMaximumComponentLength As Integer, _
+        ByRef lpFileSystemFlags As Integer, ByVal lpFileSystemNameBuffer As StringBuilder, _
+        ByVal nFileSystemNameSize As Integer) As Boolean
+
     ''' <summary>
     ''' Check Drive Box Target
     ''' </summary>
@@ -188,6 +291,44 @@ Partial Public Class Manager
 
     End Function  ' end    Private Function IsRemovableDrive(ByVal drive As String) As Boolean
 
+
+    ''' <summary>
+    ''' Rebuilds the add-drive menu with one item per attached drive. A removable drive is listed
+    ''' only with a medium in it; a drive that can't be read is passed over.
+    ''' </summary>
+    Private Sub Build_AddDrivesMenu()
+
+        Me.AddDriveToolStripMenuItem.DropDownItems.Clear()
+
+        For Each strVolumeNumber As String In System.IO.Directory.GetLogicalDrives
+            Try
+                Dim driveName As String = strVolumeNumber.Substring(0, 2)
+                If CType(GetDriveType(driveName), DriveType) = DriveType.Removable AndAlso Not IsRemovableDrive(driveName) Then
+                    Continue For
+                End If
+                Dim tsDrive As New ToolStripMenuItem(driveName, Nothing, AddressOf AddDriveMenuItem_Click)
+                tsDrive.Tag = driveName
+                Me.AddDriveToolStripMenuItem.DropDownItems.Add(tsDrive)
+            Catch ex As Exception
+            End Try
+        Next
+
+    End Sub
+
+    Private Sub AddDriveMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+        Dim tsDrive As ToolStripMenuItem = DirectCast(sender, ToolStripMenuItem)
+
+        ToolStripStatusLabel1.Text = "ファイルスキャン中..."
+        Dim tvNodeNew As TreeNode = MakeSnapshot(New DirectoryInfo(CStr(tsDrive.Tag) & "\"), TreeView.Nodes(0))
+        If Not tvNodeNew Is Nothing Then
+            TreeView.SelectedNode = tvNodeNew
+        End If
+        ToolStripStatusLabel1.Text = "カタログ作成完了！"
+
+        g_bUpdate = True
+
+    End Sub
 
     ''' <summary>
     ''' The flag is cleared only after Build_AddDrivesMenu returns. If the rebuild throws, the flag

@@ -436,6 +436,11 @@ End Class
                 Return (m_nDriveType)
             End Get
         End Property
+        Public ReadOnly Property Err() As Boolean
+            Get
+                Return (m_bError)
+            End Get
+        End Property
         ''' <summary>
         ''' m_DriveTypeName has no declared return type, so this property hands back its String as
         ''' Object.
