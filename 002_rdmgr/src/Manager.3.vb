@@ -472,6 +472,10 @@ Partial Public Class Manager
                 tvNodeChild.Tag = treeQuery
                 tvNodeChild.ImageIndex = TvImg.QUERY_WORD
                 tvNodeChild.SelectedImageIndex = TvImg.QUERY_WORD
+                ' The saved results, as AddQueryXmlTree wrote them.
+                For Each xmlNodeItem As XmlElement In xmlNodeSub
+                    treeQuery.QueryList.Add(New cTreeQueryItem(xmlNodeItem))
+                Next
             Next
         Next
 
@@ -835,6 +839,7 @@ Partial Public Class Manager
                 Exit Sub
             Else
                 treeQueryFolder.FolderName = e.Label
+                g_bUpdate = True
             End If
         End If
 

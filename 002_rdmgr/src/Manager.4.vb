@@ -312,6 +312,7 @@ Partial Public Class Manager
 
             TreeView.SelectedNode = tvNodeAdded
         End If
+        g_bUpdate = True
 
         'ハイライト消去
         If Not g_tvNodeHighLight Is Nothing Then

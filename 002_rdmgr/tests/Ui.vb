@@ -114,4 +114,13 @@ Friend Module Ui
         Return New Drawing.Point(rect.X + rect.Width \ 2, rect.Y + rect.Height \ 2)
     End Function
 
+    ''' <summary>
+    ''' Types a new label over the node, as editing it in the tree does.
+    ''' </summary>
+    Sub Rename(ByVal node As TreeNode, ByVal strText As String)
+        If Not node.IsEditing Then node.BeginEdit()
+        node.TreeView.Controls(0).Text = strText
+        node.EndEdit(False)
+    End Sub
+
 End Module
