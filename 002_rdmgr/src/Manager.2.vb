@@ -271,7 +271,7 @@ Partial Public Class Manager
 
         Next
 
-        Me.ToolStripStatusLabel1.Text = CStr(tvNodeParent.Nodes.Count) + "個の外部プログラム"
+        Me.ToolStripStatusLabel1.Text = CStr(TreeExtProgRoot.m_listPrograms.Count) + "個の外部プログラム"
         Me.ToolStripStatusLabel2.Text = ""
 
         Return True

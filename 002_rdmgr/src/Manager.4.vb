@@ -850,6 +850,8 @@ Partial Public Class Manager
             Dim _CloneItem As ListViewItem
             For Each _LvItemTarget In _SelectdItems
                 _CloneItem = CType(_LvItemTarget.Clone, ListViewItem)
+                ' Mono's Clone copies the selection too; the copy must not go with the originals below.
+                _CloneItem.Selected = False
                 ' Clones go in at the drop item's current index before any original is removed;
                 ' with A and B dropped on D in [A,B,C,D] the list becomes [A,B,C,A',B',D] and then
                 ' [C,A',B',D].

@@ -720,6 +720,7 @@ EXIST_QUERY_WORD:
 
     Public Sub SaveExtProgSettingDlgValue(ByVal ExtProgSettingDlg As frmExtProgEditDlg, ByVal Program As cTreeExtProgram)
 
+        Program.Name = ExtProgSettingDlg.txbName.Text
         Program.QueryFolderName = ExtProgSettingDlg.cmbQueryFolder.Text
         Program.OutPutXmlFile = ExtProgSettingDlg.txbXmlFile.Text
 
@@ -796,8 +797,9 @@ EXIST_QUERY_WORD:
             Exit Sub
         End If
 
-        'ListViewから該当項目を削除
+        'ListViewと外部プログラム一覧から該当項目を削除
         For Each lvItem As ListViewItem In Me.ListView.SelectedItems
+            DirectCast(g_tvNodeExtProgRoot.Tag, cTreeExtProgRoot).m_listPrograms.Remove(DirectCast(lvItem.Tag, cTreeExtProgram))
             lvItem.Remove()
             Me.g_bUpdate = True
         Next
