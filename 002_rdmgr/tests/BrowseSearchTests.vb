@@ -79,4 +79,31 @@ Public Class BrowseSearchTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub CommandsThatNeedAnAttachedDriveSayWhy()
+        Dim form As Manager = StartManager(Catalogs.Version2)
+        Try
+            ' No drive letter here: the add-drive menu stays empty, also after a device change.
+            Assert.Equal(0, form.AddDriveToolStripMenuItem.DropDownItems.Count)
+            CallPrivate(form, "WndProc", Message.Create(form.Handle, &H219, New IntPtr(&H8000), IntPtr.Zero))
+            Assert.True(CBool(GetPrivate(form, "g_bDeviceChange")))
+            Application.RaiseIdle(EventArgs.Empty)
+            Assert.False(CBool(GetPrivate(form, "g_bDeviceChange")))
+
+            Dim strMessage As String = Nothing
+            form.ListView.Items(2).Selected = True
+            OnMessageBox(DialogResult.OK, Sub(s) strMessage = s)
+            form.LvToolStripMenuItemStartExplorer.PerformClick()
+            Assert.Equal("ドライブがマウントされていません。", strMessage)
+
+            form.TreeView.SelectedNode = Child(form.TreeView.Nodes(0), "DATA")
+            Dim item As ListViewItem = form.ListView.Items(3)
+            OnMessageBox(DialogResult.OK, Sub(s) strMessage = s)
+            CallPrivate(form.ListView, "OnMouseDoubleClick", New MouseEventArgs(MouseButtons.Left, 2, Center(item.Bounds).X, Center(item.Bounds).Y, 0))
+            Assert.StartsWith("起動に失敗しました。", strMessage)
+        Finally
+            form.Close()
+        End Try
+    End Sub
+
 End Class
