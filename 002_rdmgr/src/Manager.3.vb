@@ -617,11 +617,7 @@ Partial Public Class Manager
         End Try
 
         Dim tvNodeInsertPosition As TreeNode = SearchTvNodeDriveInsertPos(treeDrive, tvNodeComputer)
-        If tvNodeInsertPosition Is Nothing Then
-            tvNodeComputer.Nodes.Add(tvNode)
-        Else
-            tvNodeComputer.Nodes.Insert(tvNodeInsertPosition.Index, tvNode)
-        End If
+        tvNodeComputer.Nodes.Insert(If(tvNodeInsertPosition Is Nothing, tvNodeComputer.Nodes.Count, tvNodeInsertPosition.Index), tvNode)
         SetDriveIcon(tvNode)
 
         Return tvNode
@@ -650,11 +646,7 @@ Partial Public Class Manager
             treeFolder.FolderAmount = SumFileSizeInFolder(tvNode)
 
             Dim tvNodeInsertPosition As TreeNode = SearchTvNodeFolderInsertPos(treeFolder, tvNodeParent)
-            If tvNodeInsertPosition Is Nothing Then
-                tvNodeParent.Nodes.Add(tvNode)
-            Else
-                tvNodeParent.Nodes.Insert(tvNodeInsertPosition.Index, tvNode)
-            End If
+            tvNodeParent.Nodes.Insert(If(tvNodeInsertPosition Is Nothing, tvNodeParent.Nodes.Count, tvNodeInsertPosition.Index), tvNode)
             My.Application.DoEvents()
         Next
 
