@@ -481,9 +481,10 @@ Partial Public Class Manager
 
         Dim TreeNodeDrive As TreeNode
         Dim TreeDrive As cTreeDrive
-        ' The drive is found by the item's VolumeNumber under the first tree root. The lookup must
-        ' find a node, or the Tag cast below fails.
+        ' The drive is found by the item's VolumeNumber under the first tree root. A hit on a drive
+        ' that is no longer in the catalogue is left out.
         TreeNodeDrive = GetDriveInfo(Me.TreeView.Nodes(0), QueryItem.VolumeNumber)
+        If TreeNodeDrive Is Nothing Then Return False
         TreeDrive = CType(TreeNodeDrive.Tag, cTreeDrive)
 
         Dim strImpage As String = LvImg.ETC

@@ -551,11 +551,11 @@ Partial Public Class Manager
 
     ''' <summary>
     ''' Records a press on the list as TreeView_MouseDown does; ListView_MouseUp opens the context
-    ''' menus after a right press.
+    ''' menus after a right press on a row, as their items act on the selected row.
     ''' </summary>
     Private Sub ListView_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListView.MouseDown
         If e.Button = System.Windows.Forms.MouseButtons.Right Then
-            g_bIsMouseDownRight = True
+            g_bIsMouseDownRight = Me.ListView.GetItemAt(e.X, e.Y) IsNot Nothing
         Else
             g_bIsMouseDownRight = False
             If e.Button = System.Windows.Forms.MouseButtons.Left Then
@@ -872,6 +872,7 @@ Partial Public Class Manager
                 _cTreeExtProgram = CType(_LvItem.Tag, cTreeExtProgram)
                 _cTreeExtProgRoot.m_listPrograms.Add(_cTreeExtProgram)
             Next
+            Me.g_bUpdate = True
         End If
 
         'ハイライト消去

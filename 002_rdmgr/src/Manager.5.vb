@@ -596,6 +596,7 @@ EXIST_QUERY_WORD:
             QueryFiles(tQuery.QueryText, tvNodeQuery, Me.TreeView.Nodes(0))
 
         Next
+        Me.g_bUpdate = True
 
         Me.ToolStripStatusLabel1.Text = "更新完了"
 
@@ -656,6 +657,7 @@ EXIST_QUERY_WORD:
         Query.QueryDate = Now
 
         QueryFiles(Query.QueryText, Me.g_tvNodeFocus, Me.TreeView.Nodes(0))
+        Me.g_bUpdate = True
 
         If Me.g_tvNodeFocus Is Me.TreeView.SelectedNode Then
             DisplayQueryFiles(Me.g_tvNodeFocus)

@@ -10,8 +10,9 @@ Public Class cExecute
     Public Shared Function ExecExtProg(ByVal Program As cTreeExtProgram, window As IWin32Window, _
                                        ByVal tvNodeFavorit As TreeNode, ByVal tvNodeComputer As TreeNode) As Boolean
 
-        ' The program name "実行しない" means only the match file is written and nothing is started.
-        If Program.Program = "実行しない" Then
+        ' The program kind 実行しない (index 2 in the edit dialog) means only the match file is
+        ' written and nothing is started.
+        If Program.ProgarmKind = 2 Then
             Return SaveXmlFile(Program, tvNodeFavorit, tvNodeComputer)
         End If
 

@@ -59,7 +59,7 @@ Public Class cTreeQueryItem
         m_strVolumeName = xmlNode.Attributes(XmlRDMconst.ATR_QUERYITEM_VOLUMENAME).Value.ToString
         m_strVolumeNumber = xmlNode.Attributes(XmlRDMconst.ATR_QUERYITEM_VOLUMNUMBER).Value.ToString
         m_strFileFullPath = xmlNode.Attributes(XmlRDMconst.ATR_QUERYITEM_FILEFULLPATH).Value.ToString
-        If (m_strFileFullPath.Substring(1, 1) = ":") Then
+        If m_strFileFullPath.Length >= 2 AndAlso m_strFileFullPath.Substring(1, 1) = ":" Then
             m_strFileFullPath = m_strFileFullPath.Substring(2)
         End If
         m_strFileName = xmlNode.Attributes(XmlRDMconst.ATR_QUERYITEM_FILENAME).Value.ToString

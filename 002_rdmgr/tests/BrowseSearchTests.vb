@@ -23,6 +23,12 @@ Public Class BrowseSearchTests
             form.ListView.Items(0).Selected = True
             form.ListView.Items(1).Selected = True
             Assert.Equal("1KB", form.ToolStripStatusLabel2.Text)
+
+            ' A right press and release below the rows opens no menu.
+            Dim ptEmpty As New Drawing.Point(10, form.ListView.ClientSize.Height - 5)
+            CallPrivate(form.ListView, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, ptEmpty.X, ptEmpty.Y, 0))
+            CallPrivate(form.ListView, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, ptEmpty.X, ptEmpty.Y, 0))
+            Assert.False(form.LvContextMenuStrip.Visible)
         Finally
             form.Close()
         End Try

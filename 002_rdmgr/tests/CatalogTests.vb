@@ -80,6 +80,9 @@ Public Class CatalogTests
         OnMessageBox(DialogResult.OK, Sub(s) strAsked = s)
         form.TvToolStripMenuItemDel.PerformClick()
         Assert.Equal("削除しますが、よろしいですか？", strAsked)
+        ' A saved hit on the deleted drive is left out of the query's list.
+        form.TreeView.SelectedNode = Child(Child(form.TreeView.Nodes(2), "音楽"), "mp3$")
+        Assert.Equal(New String() {"gone.mp3", "song.mp3"}, Rows(form).ToArray())
         ' Not attached, so no rescan: a warning and the drive stays.
         RightClick(form, Child(nodeComputer, "DATA"))
         OnMessageBox(DialogResult.OK, Sub(s) strAsked = s)

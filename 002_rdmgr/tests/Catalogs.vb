@@ -32,6 +32,8 @@ Friend Module Catalogs
     <QUERYFOLDER QueryFolderName=""音楽"">
       <QUERY QueryText=""mp3$"" QueryDate=""2020/01/02 03:04:05"">
         <QUERYITEM IsFolder=""False"" VolumeName=""DATA"" VolumeNumber=""1111"" FileName=""gone.mp3"" FileFullPath=""\music"" FileSize=""1"" LastWriteTime=""2020/01/02 03:04:05"" />
+        <QUERYITEM IsFolder=""False"" VolumeName=""BACKUP"" VolumeNumber=""2222"" FileName=""song.mp3"" FileFullPath=""\"" FileSize=""200"" LastWriteTime=""2020/01/02 03:04:05"" />
+        <QUERYITEM IsFolder=""False"" VolumeName=""ARCHIVE"" VolumeNumber=""3333"" FileName=""old.mp3"" FileFullPath=""\"" FileSize=""1"" LastWriteTime=""2020/01/02 03:04:05"" />
       </QUERY>
       <QUERY QueryText=""^music$"" QueryDate=""2020/01/02 03:04:05"" />
     </QUERYFOLDER>

@@ -15,14 +15,15 @@ Public Class ExternalProgramTests
     End Sub
 
     ''' <summary>
-    ''' Fills the edit dialog as a user would for a program on the favourites folder 音楽.
+    ''' Fills the edit dialog as a user would for a program on the favourites folder 音楽. Without a
+    ''' program the kind is 実行しない and the program box stays as the dialog leaves it.
     ''' </summary>
-    Private Shared Sub FillDialog(ByVal dlg As frmExtProgEditDlg, ByVal strName As String, ByVal strXmlFile As String, ByVal strProgram As String)
+    Private Shared Sub FillDialog(ByVal dlg As frmExtProgEditDlg, ByVal strName As String, ByVal strXmlFile As String, Optional ByVal strProgram As String = Nothing)
         dlg.txbName.Text = strName
         dlg.cmbQueryFolder.SelectedIndex = 1
         dlg.txbXmlFile.Text = strXmlFile
-        dlg.cmbProgKind.SelectedIndex = If(strProgram = "実行しない", 2, 0)
-        dlg.txbProgram.Text = strProgram
+        dlg.cmbProgKind.SelectedItem = If(strProgram Is Nothing, "実行しない", "バッチ")
+        If strProgram IsNot Nothing Then dlg.txbProgram.Text = strProgram
         dlg.cbMountDriveOnly.Checked = False
     End Sub
 
@@ -40,7 +41,7 @@ Public Class ExternalProgramTests
         Assert.Equal("2個の外部プログラム", form.ToolStripStatusLabel1.Text)
 
         OnDialog("frmExtProgEditDlg", Sub(dlg)
-                                          FillDialog(DirectCast(dlg, frmExtProgEditDlg), "書き出し", "out.xml", "実行しない")
+                                          FillDialog(DirectCast(dlg, frmExtProgEditDlg), "書き出し", "out.xml", "C:\tools\viewer.exe")
                                           DirectCast(dlg, frmExtProgEditDlg).OK_Button.PerformClick()
                                       End Sub)
         form.ToolStripMenuExtProgAdd.PerformClick()
@@ -74,15 +75,16 @@ Public Class ExternalProgramTests
     <Fact>
     Public Sub DropReordersThePrograms()
         Dim form As Manager = StartManager(Catalogs.Version2)
-        Try
-            form.TreeView.SelectedNode = form.TreeView.Nodes(3)
-            SelectRow(form, 1)
-            DropOn(form.ListView, Center(form.ListView.Items(0).Bounds), form.ListView.SelectedItems, DragDropEffects.Move)
-            Assert.Equal(New String() {"検索語", "一覧"}, Rows(form).ToArray())
-            Assert.Equal(New String() {"検索語", "一覧"}, Programs(form))
-        Finally
-            form.Close()
-        End Try
+        form.TreeView.SelectedNode = form.TreeView.Nodes(3)
+        SelectRow(form, 1)
+        DropOn(form.ListView, Center(form.ListView.Items(0).Bounds), form.ListView.SelectedItems, DragDropEffects.Move)
+        Assert.Equal(New String() {"検索語", "一覧"}, Rows(form).ToArray())
+        form.Close()
+
+        form = New Manager()
+        form.Show()
+        Assert.Equal(New String() {"検索語", "一覧"}, Programs(form))
+        form.Close()
     End Sub
 
     <Fact>
@@ -117,11 +119,16 @@ Public Class ExternalProgramTests
         Try
             form.TreeView.SelectedNode = form.TreeView.Nodes(3)
             OnDialog("frmExtProgEditDlg", Sub(dlg)
-                                              FillDialog(DirectCast(dlg, frmExtProgEditDlg), "試し", strXmlFile, "実行しない")
+                                              FillDialog(DirectCast(dlg, frmExtProgEditDlg), "試し", strXmlFile)
                                               DirectCast(dlg, frmExtProgEditDlg).btnExecute.PerformClick()
                                               DirectCast(dlg, frmExtProgEditDlg).Cancel_Button.PerformClick()
                                           End Sub)
+            ' Nothing is started, so no start error is shown.
+            Dim strError As String = Nothing
+            Dim timerError As Timer = OnMessageBox(DialogResult.OK, Sub(s) strError = s)
             form.ToolStripMenuExtProgAdd.PerformClick()
+            timerError.Stop()
+            Assert.Null(strError)
             Assert.Equal(New String() {"mp3$:song.mp3,other.mp3", "^music$:"}, QueryFiles(strXmlFile))
             Assert.Equal(2, Programs(form).Length)
         Finally

@@ -59,19 +59,27 @@ Public Class FavouritesTests
         Dim form As Manager = StartManager(Catalogs.Version2)
         Dim nodeFolder As TreeNode = Child(form.TreeView.Nodes(2), "音楽")
         form.TreeView.SelectedNode = nodeFolder.Nodes(0)
-        Assert.Equal(New String() {"gone.mp3"}, Rows(form).ToArray())
+        Assert.Equal(New String() {"gone.mp3", "old.mp3", "song.mp3"}, Rows(form).ToArray())
 
+        ' Each of these alone is a change that is written on close.
         RightClick(form, nodeFolder.Nodes(0))
         form.ToolStripMenuUpdateQuery.PerformClick()
+        form.Close()
+        form = New Manager()
+        form.Show()
+        nodeFolder = Child(form.TreeView.Nodes(2), "音楽")
+        form.TreeView.SelectedNode = nodeFolder.Nodes(0)
         Assert.Equal(New String() {"other.mp3", "song.mp3"}, Rows(form).ToArray())
 
-        DirectCast(nodeFolder.Nodes(0).Tag, cTreeQuery).QueryList.Clear()
         RightClick(form, nodeFolder)
         form.ToolStripMenuQueryFolderQueryAll.PerformClick()
         Assert.Same(nodeFolder, form.TreeView.SelectedNode)
+        form.Close()
+        form = New Manager()
+        form.Show()
+        form.TreeView.SelectedNode = Child(form.TreeView.Nodes(2), "音楽")
         Assert.Equal(New String() {"2", "1"}, form.ListView.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
 
-        ' A rename alone is a change that is written on close.
         Rename(Child(form.TreeView.Nodes(2), "文書"), "書類")
         form.Close()
         form = New Manager()
@@ -98,7 +106,7 @@ Public Class FavouritesTests
         nodeMusic.Expand()
         DropOn(form.TreeView, Center(nodeMusic.Nodes(0).Bounds), nodeMusic.Nodes(1), DragDropEffects.Move)
         Assert.Equal(New String() {"^music$", "mp3$", "^music$"}, Texts(nodeMusic))
-        Assert.Equal(1, DirectCast(nodeMusic.Nodes(1).Tag, cTreeQuery).QueryList.Count)
+        Assert.Equal(3, DirectCast(nodeMusic.Nodes(1).Tag, cTreeQuery).QueryList.Count)
         form.Close()
 
         form = New Manager()

@@ -50,8 +50,9 @@ Friend Module Ui
 
     ''' <summary>
     ''' Hands the next window of this type name that opens to answer, as a user would answer it.
+    ''' Stopping the timer it returns gives up waiting.
     ''' </summary>
-    Sub OnDialog(ByVal strTypeName As String, ByVal answer As Action(Of Form))
+    Function OnDialog(ByVal strTypeName As String, ByVal answer As Action(Of Form)) As Timer
         Dim timer As New Timer()
         timer.Interval = 50
         AddHandler timer.Tick, Sub()
@@ -64,17 +65,18 @@ Friend Module Ui
                                    Next
                                End Sub
         timer.Start()
-    End Sub
+        Return timer
+    End Function
 
     ''' <summary>
     ''' Answers the next message box with answer and hands its text to record.
     ''' </summary>
-    Sub OnMessageBox(ByVal answer As DialogResult, Optional ByVal record As Action(Of String) = Nothing)
-        OnDialog("MessageBoxForm", Sub(form)
-                                       If record IsNot Nothing Then record(CStr(GetPrivate(form, "msgbox_text")))
-                                       form.DialogResult = answer
-                                   End Sub)
-    End Sub
+    Function OnMessageBox(ByVal answer As DialogResult, Optional ByVal record As Action(Of String) = Nothing) As Timer
+        Return OnDialog("MessageBoxForm", Sub(form)
+                                              If record IsNot Nothing Then record(CStr(GetPrivate(form, "msgbox_text")))
+                                              form.DialogResult = answer
+                                          End Sub)
+    End Function
 
     ''' <summary>
     ''' The first child whose text starts with strText.
