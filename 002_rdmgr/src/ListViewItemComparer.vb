@@ -74,6 +74,7 @@ Class ListViewItemComparer
         If (itemX.SubItems(m_col).Text = itemY.SubItems(m_col).Text) Then Return 0
 
         If (m_Type = ListViewSortConst.LV_COMPARER_STRING) Then
+            If (String.Compare(itemX.SubItems(m_col).Text, itemY.SubItems(m_col).Text, StringComparison.CurrentCultureIgnoreCase) = 0) Then Return 0
             If (String.Compare(itemX.SubItems(m_col).Text, itemY.SubItems(m_col).Text, StringComparison.CurrentCultureIgnoreCase) < 0) Then
                 If (m_Direction = ListViewSortConst.LV_COMPARER_ASC) Then
                     Return -1
@@ -97,6 +98,7 @@ Class ListViewItemComparer
             If (IsNumeric(itemY.SubItems(m_col).Text)) Then
                 itemYval = CType(itemY.SubItems(m_col).Text, Long)
             End If
+            If (itemXval = itemYval) Then Return 0
             If (itemXval < itemYval) Then
                 If (m_Direction = ListViewSortConst.LV_COMPARER_ASC) Then
                     Return -1

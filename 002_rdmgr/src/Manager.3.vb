@@ -334,6 +334,7 @@ Partial Public Class Manager
                             ' another letter.
                             Dim props As New ManagementObject("Win32_LogicalDisk=""" & driveName & """")
                             strDriveNumber = props.Properties("VolumeSerialNumber").Value
+                            props.Dispose()
                             If strDriveNumber = treeDrive.VolumeNumber Then
                                 strDriveLetter = driveName
                                 treeDrive.Mount = True
@@ -887,7 +888,7 @@ Partial Public Class Manager
             ' Restores the back color saved in g_colorPrevTvNodeHighLight when the node was
             ' highlighted.
             g_tvNodeHighLight.BackColor = g_colorPrevTvNodeHighLight
-            g_tvNodeFocus.ForeColor = TreeView.ForeColor
+            g_tvNodeHighLight.ForeColor = TreeView.ForeColor
         End If
         g_tvNodeHighLight = Nothing
     End Sub

@@ -248,7 +248,7 @@ Partial Public Class Manager
                         'NewNodeがすでにあるときはしない (0:検索ない 1:検索あり)
                         Dim NewTvNode As TreeNode = Nothing
                         Dim tvn2 As TreeNode
-                        For Each tvn2 In tvNodeDrop.Nodes
+                        For Each tvn2 In tvNodeDrop.Parent.Nodes
                             If String.Compare(tvn2.Text, lvi.Text, StringComparison.CurrentCultureIgnoreCase) = 0 Then
                                 bIsExist = True
                                 Exit For

@@ -849,7 +849,8 @@ EXIST_QUERY_WORD:
     Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
 
         Dim dlg As frmAboutBox = New frmAboutBox
-        frmAboutBox.ShowDialog(Me)
+        dlg.ShowDialog(Me)
+        dlg.Dispose()
 
     End Sub
 

@@ -332,6 +332,7 @@ End Class
             ' CLng turns a missing WMI value (Nothing) into 0 instead of failing.
             m_nDiskSpace = CLng(mo.Properties("Size").Value)
             m_nFreeSpace = CLng(mo.Properties("FreeSpace").Value)
+            mo.Dispose()
             m_strDriveLetter = strDriveLetter
             ' Only this constructor sets Mount True. Drives loaded from XML start unmounted.
             m_bMount = True

@@ -36,8 +36,9 @@ Public Class cExecute
         strExecParam = ""
         i = 0
         ' Each parameter adds its Command directly followed by the entered or picked value, with
-        ' one space between parameters. Values are not quoted: Command "-o " and folder C:\My
-        ' Files give "-o C:\My Files", which splits at the space in the path.
+        ' one space between parameters. A picked folder or file is put in double quotes, so Command
+        ' "-o " and folder C:\My Files give -o "C:\My Files" and the path stays one argument; a
+        ' drive root's closing backslash is doubled so that it does not escape the quote.
         For Each oProgramParam In Program.m_listPrams
             '引数をセットする
             If i > 0 Then
@@ -48,6 +49,7 @@ Public Class cExecute
                 Case "(入力)"
                     Dim oInput As New frmExecInputDlg(oProgramParam.ParamType, oProgramParam.Prompt)
                     If oInput.ShowDialog(window) <> DialogResult.OK Then
+                        oInput.Dispose()
                         Return False
                     End If
                     strExecParam = strExecParam & oInput.Value
@@ -58,10 +60,11 @@ Public Class cExecute
                     oDlg.Description = oProgramParam.Prompt
                     oDlg.ShowNewFolderButton = True
                     If oDlg.ShowDialog() <> DialogResult.OK Then
+                        oDlg.Dispose()
                         Return False
                     End If
 
-                    strExecParam = strExecParam & oDlg.SelectedPath
+                    strExecParam = strExecParam & """" & oDlg.SelectedPath & If(oDlg.SelectedPath.EndsWith("\"), "\", "") & """"
                     oDlg.Dispose()
 
                 Case "(ファイル選択)"
@@ -70,9 +73,11 @@ Public Class cExecute
                     oDlg.RestoreDirectory = True
                     oDlg.Filter = "全てのファイル(*.*)|*.*"
                     If oDlg.ShowDialog(window) <> DialogResult.OK Then
+                        oDlg.Dispose()
                         Return False
                     End If
-                    strExecParam = strExecParam & oDlg.FileName
+                    strExecParam = strExecParam & """" & oDlg.FileName & """"
+                    oDlg.Dispose()
                 Case Else
 
             End Select
@@ -90,6 +95,8 @@ Public Class cExecute
         Dim p As System.Diagnostics.Process
         Try
             p = System.Diagnostics.Process.Start(procstratinf)
+            If p IsNot Nothing Then p.Dispose()
+            Return True
         Catch ex As Exception
             'エラーが発生したとき
             MsgBox(ex.Message, MsgBoxStyle.Critical, "プログラム実行エラー")

@@ -184,7 +184,7 @@ Public Class frmExtProgEditDlg
             Exit Sub
         End If
 
-        For i As Integer = 0 To Me.lbxQueryWord.SelectedItems.Count - 1
+        For i As Integer = Me.lbxQueryWord.SelectedItems.Count - 1 To 0 Step -1
             Me.lbxQueryWord.Items.Remove(Me.lbxQueryWord.SelectedItems.Item(i))
         Next
 

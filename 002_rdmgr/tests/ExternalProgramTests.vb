@@ -155,6 +155,10 @@ Public Class ExternalProgramTests
                                               dlg.btnParamAdd.PerformClick()
                                               dlg.txbCommand.Text = "--all"
                                               dlg.btnParamAdd.PerformClick()
+                                              dlg.txbCommand.Text = "-d "
+                                              dlg.cmbParam.SelectedIndex = 1
+                                              dlg.txbPrompt.Text = "出力先"
+                                              dlg.btnParamAdd.PerformClick()
                                               dlg.OK_Button.PerformClick()
                                           End Sub)
             form.ToolStripMenuExtProgAdd.PerformClick()
@@ -167,6 +171,12 @@ Public Class ExternalProgramTests
                                             dlg.rtxbNumber.Text = "12"
                                             dlg.OK_Button.PerformClick()
                                         End Sub)
+            ' A chosen folder whose name holds a space stays one argument.
+            Dim strOut As String = Directory.CreateDirectory(Path.Combine(strFolder, "out dir")).FullName
+            OnDialog("DialogForm", Sub(dlgForm)
+                                       DirectCast(GetPrivate(dlgForm, "owner"), FolderBrowserDialog).SelectedPath = strOut
+                                       dlgForm.Controls.OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
+                                   End Sub)
             form.ToolStripMenuExtProgExec.PerformClick()
             Assert.Equal("回数", strPrompt)
             Assert.True(File.Exists(Path.Combine(strFolder, "m.xml")))
@@ -176,7 +186,7 @@ Public Class ExternalProgramTests
                 Threading.Thread.Sleep(100)
             End While
             Threading.Thread.Sleep(200)
-            Assert.Equal(New String() {"-n", "12", "--all"}, File.ReadAllLines(strArgs))
+            Assert.Equal(New String() {"-n", "12", "--all", "-d", strOut}, File.ReadAllLines(strArgs))
         Finally
             form.Close()
         End Try

@@ -99,6 +99,12 @@ Public Class FavouritesTests
         ' From the list of latest searches onto a favourites folder.
         form.TreeView.SelectedNode = form.TreeView.Nodes(1)
         form.ListView.Items(0).Selected = True
+        ' Dragged over a folder and out of the tree, the folder loses its highlight.
+        Dim colorDocs As Drawing.Color = nodeDocs.BackColor
+        DropOn(form.TreeView, Center(nodeDocs.Bounds), form.ListView.SelectedItems, DragDropEffects.Copy, "OnDragOver")
+        Assert.Equal(Drawing.Color.Aqua, nodeDocs.BackColor)
+        CallPrivate(form.TreeView, "OnDragLeave", EventArgs.Empty)
+        Assert.Equal(colorDocs, nodeDocs.BackColor)
         DropOn(form.TreeView, Center(nodeDocs.Bounds), form.ListView.SelectedItems, DragDropEffects.Copy)
         Assert.Equal(New String() {"txt$"}, Texts(nodeDocs))
 

@@ -104,12 +104,13 @@ Friend Module Ui
     End Function
 
     ''' <summary>
-    ''' Drops data on the control at a point in its client area, as the mouse would.
+    ''' Drops data on the control at a point in its client area, as the mouse would; given
+    ''' "OnDragOver", drags it over that point instead.
     ''' </summary>
-    Sub DropOn(ByVal control As Control, ByVal ptClient As Drawing.Point, ByVal data As Object, ByVal effect As DragDropEffects)
+    Sub DropOn(ByVal control As Control, ByVal ptClient As Drawing.Point, ByVal data As Object, ByVal effect As DragDropEffects, Optional ByVal strEvent As String = "OnDragDrop")
         Dim ptScreen As Drawing.Point = control.PointToScreen(ptClient)
         Dim e As New DragEventArgs(New DataObject(data), 0, ptScreen.X, ptScreen.Y, DragDropEffects.All, effect)
-        CallPrivate(control, "OnDragDrop", e)
+        CallPrivate(control, strEvent, e)
     End Sub
 
     Function Center(ByVal rect As Drawing.Rectangle) As Drawing.Point
