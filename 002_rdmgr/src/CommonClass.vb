@@ -1,7 +1,5 @@
 Imports System.Windows.Forms
-Imports System.Data.SqlTypes
 Imports System.IO
-Imports Microsoft.Win32
 Imports System.Xml
 
 

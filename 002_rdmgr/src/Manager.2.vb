@@ -1,8 +1,6 @@
 Imports System.IO
 Imports System.Xml
 Imports Plugin
-Imports System.Runtime.Serialization.Formatters.Binary
-Imports System.Environment
 Imports System.Text
 
 Partial Public Class Manager

@@ -5,13 +5,7 @@ Imports Microsoft.VisualBasic
 Imports System.Management
 Imports System.Xml
 
-Imports rdmgr.MySubModule
-Imports rdmgr.RDMgrData
 Imports rdmgr.XmlRDMconst
-Imports rdmgr.RDmgr_Ini
-
-Imports Microsoft.Win32
-Imports System.Runtime.InteropServices
 
 Imports Plugin
 

@@ -1,9 +1,4 @@
 Imports System.IO
-Imports Microsoft.Win32
-Imports System.Xml.Serialization
-Imports System.Runtime.InteropServices
-Imports System.Text
-Imports System.Management
 Imports Plugin
 
 Partial Public Class Manager
