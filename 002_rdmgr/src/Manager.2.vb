@@ -304,25 +304,25 @@ Partial Public Class Manager
 
     Private Function AddLvItem(ByVal Drive As cTreeDrive, ByVal tvNode As TreeNode) As Boolean
 
-        Dim strImpage As String = LvImg.HDD
+        Dim strImage As String = LvImg.HDD
         ' Drive types other than 3, 5 and 2 keep the HDD image.
         Select Case Drive.DriveType
             Case 3
-                strImpage = LvImg.HDD
+                strImage = LvImg.HDD
             Case 5
-                strImpage = LvImg.CD
+                strImage = LvImg.CD
             Case 2
-                strImpage = LvImg.FD
+                strImage = LvImg.FD
         End Select
         ' Precedence: ExcludeQuery overrides Broken, which overrides the drive type image.
         If Drive.Broken = True Then
-            strImpage = LvImg.HDD_BROKEN
+            strImage = LvImg.HDD_BROKEN
         End If
         If Drive.ExcludeQuery = True Then
-            strImpage = LvImg.EXCLUDE_QUERY
+            strImage = LvImg.EXCLUDE_QUERY
         End If
 
-        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(Drive.VolumeName, strImpage)
+        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(Drive.VolumeName, strImage)
         lviRecord.ToolTipText = Drive.VolumeName
         Dim strSubItem As String
 
@@ -342,8 +342,8 @@ Partial Public Class Manager
 
     Private Function AddLvItem(ByVal TreeFolder As cTreeFolder, ByVal tvNode As TreeNode) As Boolean
 
-        Dim strImpage As String = LvImg.CLOSEFOLDER
-        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(TreeFolder.FolderName, strImpage)
+        Dim strImage As String = LvImg.CLOSEFOLDER
+        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(TreeFolder.FolderName, strImage)
         lviRecord.ToolTipText = TreeFolder.FolderName
         Dim strSubItem As String
 
@@ -359,7 +359,7 @@ Partial Public Class Manager
 
     Private Function AddLvItem(ByVal File As cTreeFile, ByVal bMount As Boolean) As Boolean
 
-        Dim strImpage As String = LvImg.ETC
+        Dim strImage As String = LvImg.ETC
         Dim strKey As String
 
         ' The icon is read from the real file, so this is tried only when the drive is mounted.
@@ -371,17 +371,17 @@ Partial Public Class Manager
                 Try
                     Dim icFace As Icon = Icon.ExtractAssociatedIcon(File.FileFullName)
                     Me.ListNodeImageList.Images.Add(strKey, icFace)
-                    strImpage = strKey
+                    strImage = strKey
                 Catch ex As Exception
                 End Try
             Else
-                strImpage = strKey
+                strImage = strKey
             End If
         End If
 
         ' File rows get no Tag, unlike folder rows, so handlers that read Tag as cLvItem must
         ' allow Nothing here.
-        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(File.FileName, strImpage)
+        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(File.FileName, strImage)
         lviRecord.ToolTipText = File.FileName
         Dim strSubItem As String
 
@@ -396,8 +396,8 @@ Partial Public Class Manager
 
     Private Function AddLvItem(ByVal QueryFolder As cTreeQueryFolder, ByVal tvNode As TreeNode) As Boolean
 
-        Dim strImpage As String = LvImg.CLOSEFOLDER
-        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(QueryFolder.FolderName, strImpage)
+        Dim strImage As String = LvImg.CLOSEFOLDER
+        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(QueryFolder.FolderName, strImage)
         lviRecord.ToolTipText = QueryFolder.FolderName
         Dim strSubItem As String
 
@@ -410,8 +410,8 @@ Partial Public Class Manager
     Private Function AddLvItem(ByVal Program As cTreeExtProgram) As Boolean
 
         Dim lviRecord As ListViewItem = Me.ListView.Items.Add(Program.Name)
-        ' ProgarmKind 0 gets the DOS image; every other value gets the Windows image.
-        If Program.ProgarmKind = 0 Then
+        ' ProgramKind 0 gets the DOS image; every other value gets the Windows image.
+        If Program.ProgramKind = 0 Then
             lviRecord.ImageKey = LvImg.PROG_DOS
         Else
             lviRecord.ImageKey = LvImg.PROG_WIN
@@ -485,10 +485,10 @@ Partial Public Class Manager
         If TreeNodeDrive Is Nothing Then Return False
         TreeDrive = CType(TreeNodeDrive.Tag, cTreeDrive)
 
-        Dim strImpage As String = LvImg.ETC
+        Dim strImage As String = LvImg.ETC
 
         If QueryItem.IsFolder = True Then
-            strImpage = LvImg.CLOSEFOLDER
+            strImage = LvImg.CLOSEFOLDER
         End If
 
         ' Folders always keep the folder image. Only files on a mounted drive get an extracted
@@ -499,15 +499,15 @@ Partial Public Class Manager
                 Try
                     Dim icFace As Icon = Icon.ExtractAssociatedIcon(QueryItem.FileFullName)
                     Me.ListNodeImageList.Images.Add(strKey, icFace)
-                    strImpage = strKey
+                    strImage = strKey
                 Catch ex As Exception
                 End Try
             Else
-                strImpage = strKey
+                strImage = strKey
             End If
         End If
 
-        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(QueryItem.FileName, strImpage)
+        Dim lviRecord As ListViewItem = Me.ListView.Items.Add(QueryItem.FileName, strImage)
         lviRecord.ToolTipText = QueryItem.FileName
         Dim strSubItem As String
 
@@ -602,7 +602,7 @@ Partial Public Class Manager
                 xmlAttr = xmlDoc.CreateAttribute(XmlRDMconst.ATR_DRIVE_VOLUMENAME)
                 xmlAttr.Value = TreeDrive.VolumeName
                 xmlNodeCurrent.Attributes.Append(xmlAttr)
-                xmlAttr = xmlDoc.CreateAttribute(XmlRDMconst.ATR_DRIVE_VOLUMNUMBER)
+                xmlAttr = xmlDoc.CreateAttribute(XmlRDMconst.ATR_DRIVE_VOLUMENUMBER)
                 xmlAttr.Value = TreeDrive.VolumeNumber
                 xmlNodeCurrent.Attributes.Append(xmlAttr)
                 xmlAttr = xmlDoc.CreateAttribute(XmlRDMconst.ATR_DRIVE_DRIVETYPE)

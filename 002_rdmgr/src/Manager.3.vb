@@ -53,7 +53,7 @@ Partial Public Class Manager
         With tvNodeQueryRoot
             Dim tvNodeParent As TreeNode
             Dim tvNodeChild As TreeNode
-            Dim xmlAtribute As XmlAttribute
+            Dim xmlAttr As XmlAttribute
 
             ' New elements must come from the document that owns the target, otherwise AppendChild
             ' throws.
@@ -68,46 +68,46 @@ Partial Public Class Manager
             For Each tvNodeParent In .Nodes
                 treeQueryFolder = tvNodeParent.Tag
                 xmlElement_QueryFolder = xmlDoc.CreateElement(TAG_QUERYFOLDER)
-                xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERYFOLDER_QUERYFOLDERNAME)
-                xmlAtribute.Value = treeQueryFolder.FolderName
-                xmlElement_QueryFolder.Attributes.Append(xmlAtribute)
+                xmlAttr = xmlDoc.CreateAttribute(ATR_QUERYFOLDER_QUERYFOLDERNAME)
+                xmlAttr.Value = treeQueryFolder.FolderName
+                xmlElement_QueryFolder.Attributes.Append(xmlAttr)
 
                 For Each tvNodeChild In tvNodeParent.Nodes
                     treeQuery = tvNodeChild.Tag
                     xmlElement_Query = xmlDoc.CreateElement(TAG_QUERY)
-                    xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERY_QUERYTEXT)
-                    xmlAtribute.Value = treeQuery.QueryText
-                    xmlElement_Query.Attributes.Append(xmlAtribute)
-                    xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERY_QUERYDATE)
-                    xmlAtribute.Value = treeQuery.QueryDate
-                    xmlElement_Query.Attributes.Append(xmlAtribute)
+                    xmlAttr = xmlDoc.CreateAttribute(ATR_QUERY_QUERYTEXT)
+                    xmlAttr.Value = treeQuery.QueryText
+                    xmlElement_Query.Attributes.Append(xmlAttr)
+                    xmlAttr = xmlDoc.CreateAttribute(ATR_QUERY_QUERYDATE)
+                    xmlAttr.Value = treeQuery.QueryDate
+                    xmlElement_Query.Attributes.Append(xmlAttr)
 
                     With treeQuery
                         For Each treeQueryItem In .QueryList
                             'クエリの検索結果(ヒットしたファイル)をXmlタグに記録
                             xmlElement_QueryItem = xmlDoc.CreateElement(TAG_QUERYITEM)
-                            xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERYITEM_ISFOLDER)
+                            xmlAttr = xmlDoc.CreateAttribute(ATR_QUERYITEM_ISFOLDER)
                             ' Boolean.ToString writes "True" or "False".
-                            xmlAtribute.Value = treeQueryItem.IsFolder.ToString
-                            xmlElement_QueryItem.Attributes.Append(xmlAtribute)
-                            xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERYITEM_VOLUMENAME)
-                            xmlAtribute.Value = treeQueryItem.VolumeName
-                            xmlElement_QueryItem.Attributes.Append(xmlAtribute)
-                            xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERYITEM_VOLUMNUMBER)
-                            xmlAtribute.Value = treeQueryItem.VolumeNumber
-                            xmlElement_QueryItem.Attributes.Append(xmlAtribute)
-                            xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERYITEM_FILENAME)
-                            xmlAtribute.Value = treeQueryItem.FileName
-                            xmlElement_QueryItem.Attributes.Append(xmlAtribute)
-                            xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERYITEM_FILEFULLPATH)
-                            xmlAtribute.Value = treeQueryItem.FileFullPath
-                            xmlElement_QueryItem.Attributes.Append(xmlAtribute)
-                            xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERYITEM_FILESIZE)
-                            xmlAtribute.Value = treeQueryItem.FileSize
-                            xmlElement_QueryItem.Attributes.Append(xmlAtribute)
-                            xmlAtribute = xmlDoc.CreateAttribute(ATR_QUERYITEM_LASTWRITETIME)
-                            xmlAtribute.Value = treeQueryItem.LastWriteTime
-                            xmlElement_QueryItem.Attributes.Append(xmlAtribute)
+                            xmlAttr.Value = treeQueryItem.IsFolder.ToString
+                            xmlElement_QueryItem.Attributes.Append(xmlAttr)
+                            xmlAttr = xmlDoc.CreateAttribute(ATR_QUERYITEM_VOLUMENAME)
+                            xmlAttr.Value = treeQueryItem.VolumeName
+                            xmlElement_QueryItem.Attributes.Append(xmlAttr)
+                            xmlAttr = xmlDoc.CreateAttribute(ATR_QUERYITEM_VOLUMENUMBER)
+                            xmlAttr.Value = treeQueryItem.VolumeNumber
+                            xmlElement_QueryItem.Attributes.Append(xmlAttr)
+                            xmlAttr = xmlDoc.CreateAttribute(ATR_QUERYITEM_FILENAME)
+                            xmlAttr.Value = treeQueryItem.FileName
+                            xmlElement_QueryItem.Attributes.Append(xmlAttr)
+                            xmlAttr = xmlDoc.CreateAttribute(ATR_QUERYITEM_FILEFULLPATH)
+                            xmlAttr.Value = treeQueryItem.FileFullPath
+                            xmlElement_QueryItem.Attributes.Append(xmlAttr)
+                            xmlAttr = xmlDoc.CreateAttribute(ATR_QUERYITEM_FILESIZE)
+                            xmlAttr.Value = treeQueryItem.FileSize
+                            xmlElement_QueryItem.Attributes.Append(xmlAttr)
+                            xmlAttr = xmlDoc.CreateAttribute(ATR_QUERYITEM_LASTWRITETIME)
+                            xmlAttr.Value = treeQueryItem.LastWriteTime
+                            xmlElement_QueryItem.Attributes.Append(xmlAttr)
                             xmlElement_Query.AppendChild(xmlElement_QueryItem)
                         Next
                     End With
@@ -135,7 +135,7 @@ Partial Public Class Manager
 
             Dim treeExtProgram As cTreeExtProgram
             Dim xmlElement_ExtProg As XmlElement
-            Dim xmlAtribute As XmlAttribute
+            Dim xmlAttr As XmlAttribute
             Dim StrBool As String
 
             Dim prmProgramParam As cProgramParam
@@ -148,74 +148,74 @@ Partial Public Class Manager
 
             For Each treeExtProgram In treeExtProgRoot.m_listPrograms
                 xmlElement_ExtProg = xmlDoc.CreateElement(TAG_EXTPROG)
-                xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_NAME)
-                xmlAtribute.Value = treeExtProgram.Name
-                xmlElement_ExtProg.Attributes.Append(xmlAtribute)
-                xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_QUERYFOLDERNAME)
-                xmlAtribute.Value = treeExtProgram.QueryFolderName
-                xmlElement_ExtProg.Attributes.Append(xmlAtribute)
-                xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_XMLFILE)
-                xmlAtribute.Value = treeExtProgram.OutPutXmlFile
-                xmlElement_ExtProg.Attributes.Append(xmlAtribute)
-                xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_MOUNTDRIVEONLY)
+                xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_NAME)
+                xmlAttr.Value = treeExtProgram.Name
+                xmlElement_ExtProg.Attributes.Append(xmlAttr)
+                xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_QUERYFOLDERNAME)
+                xmlAttr.Value = treeExtProgram.QueryFolderName
+                xmlElement_ExtProg.Attributes.Append(xmlAttr)
+                xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_XMLFILE)
+                xmlAttr.Value = treeExtProgram.OutPutXmlFile
+                xmlElement_ExtProg.Attributes.Append(xmlAttr)
+                xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_MOUNTDRIVEONLY)
                 If treeExtProgram.MountDriveOnly = True Then
                     StrBool = "True"
                 Else
                     StrBool = "False"
                 End If
-                xmlAtribute.Value = StrBool
-                xmlElement_ExtProg.Attributes.Append(xmlAtribute)
-                xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_INCLUDEEXDRIVE)
+                xmlAttr.Value = StrBool
+                xmlElement_ExtProg.Attributes.Append(xmlAttr)
+                xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_INCLUDEEXDRIVE)
                 If treeExtProgram.IncludeExDrive = True Then
                     StrBool = "True"
                 Else
                     StrBool = "False"
                 End If
-                xmlAtribute.Value = StrBool
-                xmlElement_ExtProg.Attributes.Append(xmlAtribute)
-                xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_PROGRAMKIND)
-                xmlAtribute.Value = treeExtProgram.ProgarmKind
-                xmlElement_ExtProg.Attributes.Append(xmlAtribute)
-                xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_PROGRAM)
-                xmlAtribute.Value = treeExtProgram.Program
-                xmlElement_ExtProg.Attributes.Append(xmlAtribute)
-                xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_DISPLAYWINDOW)
+                xmlAttr.Value = StrBool
+                xmlElement_ExtProg.Attributes.Append(xmlAttr)
+                xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_PROGRAMKIND)
+                xmlAttr.Value = treeExtProgram.ProgramKind
+                xmlElement_ExtProg.Attributes.Append(xmlAttr)
+                xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_PROGRAM)
+                xmlAttr.Value = treeExtProgram.Program
+                xmlElement_ExtProg.Attributes.Append(xmlAttr)
+                xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_DISPLAYWINDOW)
 
                 If treeExtProgram.DisplayWindow = True Then
                     StrBool = "True"
                 Else
                     StrBool = "False"
                 End If
-                xmlAtribute.Value = StrBool
-                xmlElement_ExtProg.Attributes.Append(xmlAtribute)
+                xmlAttr.Value = StrBool
+                xmlElement_ExtProg.Attributes.Append(xmlAttr)
 
                 xmlElement_ExtProg_Words = xmlDoc.CreateElement(TAG_EXTPROG_WORDS)
                 ' Words is attached before Params, so every program element lists its words first.
                 xmlElement_ExtProg.AppendChild(xmlElement_ExtProg_Words)
                 For Each strWord In treeExtProgram.m_listStrQueryWord
                     xmlElement_ExtProg_Word = xmlDoc.CreateElement(TAG_EXTPROG_WORDS_WORD)
-                    xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_WORDS_WORD_TEXT)
-                    xmlAtribute.Value = strWord
-                    xmlElement_ExtProg_Word.Attributes.Append(xmlAtribute)
+                    xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_WORDS_WORD_TEXT)
+                    xmlAttr.Value = strWord
+                    xmlElement_ExtProg_Word.Attributes.Append(xmlAttr)
                     xmlElement_ExtProg_Words.AppendChild(xmlElement_ExtProg_Word)
                 Next
 
                 xmlElement_ExtProg_Params = xmlDoc.CreateElement(TAG_EXTPROG_PARAMS)
                 xmlElement_ExtProg.AppendChild(xmlElement_ExtProg_Params)
-                For Each prmProgramParam In treeExtProgram.m_listPrams
+                For Each prmProgramParam In treeExtProgram.m_listParams
                     xmlElement_ExtProg_Param = xmlDoc.CreateElement(TAG_EXTPROG_PARAMS_PARAM)
-                    xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_PARAMS_PARAM_COMMAND)
-                    xmlAtribute.Value = prmProgramParam.Command
-                    xmlElement_ExtProg_Param.Attributes.Append(xmlAtribute)
-                    xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_PARAMS_PARAM_PARAM)
-                    xmlAtribute.Value = prmProgramParam.Param
-                    xmlElement_ExtProg_Param.Attributes.Append(xmlAtribute)
-                    xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_PARAMS_PARAM_PARAMTYPE)
-                    xmlAtribute.Value = prmProgramParam.ParamType
-                    xmlElement_ExtProg_Param.Attributes.Append(xmlAtribute)
-                    xmlAtribute = xmlDoc.CreateAttribute(ATR_EXTPROG_PARAMS_PARAM_PROMPT)
-                    xmlAtribute.Value = prmProgramParam.Prompt
-                    xmlElement_ExtProg_Param.Attributes.Append(xmlAtribute)
+                    xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_PARAMS_PARAM_COMMAND)
+                    xmlAttr.Value = prmProgramParam.Command
+                    xmlElement_ExtProg_Param.Attributes.Append(xmlAttr)
+                    xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_PARAMS_PARAM_PARAM)
+                    xmlAttr.Value = prmProgramParam.Param
+                    xmlElement_ExtProg_Param.Attributes.Append(xmlAttr)
+                    xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_PARAMS_PARAM_PARAMTYPE)
+                    xmlAttr.Value = prmProgramParam.ParamType
+                    xmlElement_ExtProg_Param.Attributes.Append(xmlAttr)
+                    xmlAttr = xmlDoc.CreateAttribute(ATR_EXTPROG_PARAMS_PARAM_PROMPT)
+                    xmlAttr.Value = prmProgramParam.Prompt
+                    xmlElement_ExtProg_Param.Attributes.Append(xmlAttr)
                     xmlElement_ExtProg_Params.AppendChild(xmlElement_ExtProg_Param)
                 Next
                 xmlElmExtProgRoot.AppendChild(xmlElement_ExtProg)
@@ -508,8 +508,8 @@ Partial Public Class Manager
 
         g_tvNodeQueryRoot = TreeView.Nodes.Add("お気に入りの検索")
         g_tvNodeQueryRoot.Tag = New cTreeQueryRoot(g_tvNodeQueryRoot.Text)
-        g_tvNodeQueryRoot.ImageIndex = TvImg.FAVORITROOT
-        g_tvNodeQueryRoot.SelectedImageIndex = TvImg.FAVORITROOT
+        g_tvNodeQueryRoot.ImageIndex = TvImg.FAVORITEROOT
+        g_tvNodeQueryRoot.SelectedImageIndex = TvImg.FAVORITEROOT
 
         g_tvNodeExtProgRoot = TreeView.Nodes.Add("外部プログラム")
         g_tvNodeExtProgRoot.Tag = New cTreeExtProgRoot(g_tvNodeExtProgRoot.Text)

@@ -451,9 +451,9 @@ Partial Public Class Manager
             If g_tvNodeFocus.Parent Is g_tvNodeQueryRootTemp Then
                 ' Add to favorites is enabled only for queries directly under
                 ' g_tvNodeQueryRootTemp.
-                Me.ToolStripMenuAddToFavorits.Enabled = True
+                Me.ToolStripMenuAddToFavorites.Enabled = True
             Else
-                Me.ToolStripMenuAddToFavorits.Enabled = False
+                Me.ToolStripMenuAddToFavorites.Enabled = False
             End If
             Me.TvContextMenuStripQuery.Show(Me.TreeView, New Point(e.X, e.Y))
         ElseIf TypeOf g_tvNodeFocus.Tag Is cTreeExtProgRoot Then
@@ -469,19 +469,19 @@ Partial Public Class Manager
 
 #Region "ListView ドラッグ＆ドロップイベント処理"
     Private Sub ListView_ItemSelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles ListView.ItemSelectionChanged
-        Dim _SelectdItem As ListViewItem
+        Dim _SelectedItem As ListViewItem
 
         If Me.ListView.SelectedItems.Count > 0 Then
             Me.cbQueryWord.Text = Me.ListView.SelectedItems(0).Text
-            Dim _TtlSize As Long = 0
+            Dim _TotalSize As Long = 0
             If g_ListViewType = ListViewType.FoldersAndFiles Then
-                For Each _SelectdItem In Me.ListView.SelectedItems
+                For Each _SelectedItem In Me.ListView.SelectedItems
                     ' Column 1 must hold a number CLng can parse; only the files view adds sizes,
                     ' other views show the size of zero.
-                    _TtlSize += CLng(_SelectdItem.SubItems(1).Text)
+                    _TotalSize += CLng(_SelectedItem.SubItems(1).Text)
                 Next
             End If
-            Me.ToolStripStatusLabel2.Text = Utility.ExchangeUnit(_TtlSize)
+            Me.ToolStripStatusLabel2.Text = Utility.ExchangeUnit(_TotalSize)
         Else
             ' Clearing the selection leaves the status label at its last value.
             Me.cbQueryWord.Text = ""
@@ -508,7 +508,7 @@ Partial Public Class Manager
 
         'ListViewItemComparer クラスのインスタンスを作成、
         'ListViewItemSorter プロパティが参照できるよう ListViewItemComparer クラスオブジェクトを格納しておく
-        Dim _ListViewItemComarer As ListViewItemComparer = New ListViewItemComparer(e.Column)
+        Dim _ListViewItemComparer As ListViewItemComparer = New ListViewItemComparer(e.Column)
 
         Select Case g_ListViewType
             Case ListViewType.FoldersAndFiles
@@ -539,10 +539,10 @@ Partial Public Class Manager
         End If
 
         '列番号を渡して、ItemSorterプロパティを設定する
-        _ListViewItemComarer.Direction = _ListViewStatus.SortDirection
+        _ListViewItemComparer.Direction = _ListViewStatus.SortDirection
         ' The comparer type comes from the column-type list at the sort column index.
-        _ListViewItemComarer.Type = _ListViewStatus.m_listColumnType(_ListViewStatus.SortColumnIndex)
-        Me.ListView.ListViewItemSorter = _ListViewItemComarer
+        _ListViewItemComparer.Type = _ListViewStatus.m_listColumnType(_ListViewStatus.SortColumnIndex)
+        Me.ListView.ListViewItemSorter = _ListViewItemComparer
 
         ' Assigning the comparer sorts the items once; clearing it right after keeps that order
         ' but stops later item inserts from being re-sorted automatically.
@@ -721,15 +721,15 @@ Partial Public Class Manager
                 'ListViewにドロップされた時、
                 'ドロップ時のADEを取得（move or copy)
                 'move なら元データを削除する
-                Dim _SelectdItems As ListView.SelectedListViewItemCollection = Me.ListView.SelectedItems
-                Dim _cLvItem As cLvItem = CType(_SelectdItems(0).Tag, cLvItem)
+                Dim _SelectedItems As ListView.SelectedListViewItemCollection = Me.ListView.SelectedItems
+                Dim _cLvItem As cLvItem = CType(_SelectedItems(0).Tag, cLvItem)
                 Dim dde As DragDropEffects
                 ' Queries from g_tvNodeQueryRootTemp are offered only as Copy, so the Move cleanup
                 ' below never runs for them.
                 If _cLvItem.tvNodeParent Is g_tvNodeQueryRootTemp Then
-                    dde = Me.ListView.DoDragDrop(_SelectdItems, DragDropEffects.Copy)
+                    dde = Me.ListView.DoDragDrop(_SelectedItems, DragDropEffects.Copy)
                 Else
-                    dde = Me.ListView.DoDragDrop(_SelectdItems, DragDropEffects.All)
+                    dde = Me.ListView.DoDragDrop(_SelectedItems, DragDropEffects.All)
                 End If
 
                 ' A Move result means TreeView_DragDrop has already added copies before DoDragDrop
@@ -737,7 +737,7 @@ Partial Public Class Manager
                 ' queries.
                 If (dde And DragDropEffects.Move) = DragDropEffects.Move Then
                     Dim _Lvi As ListViewItem
-                    For Each _Lvi In _SelectdItems
+                    For Each _Lvi In _SelectedItems
                         _cLvItem = CType(_Lvi.Tag, cLvItem)
                         _cLvItem.tvNodeParent.Remove()
                         _Lvi.Remove()
@@ -841,14 +841,14 @@ Partial Public Class Manager
 
         If e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Then
             'ListView クラスの時
-            Dim _SelectdItems As ListView.SelectedListViewItemCollection
-            _SelectdItems = CType(e.Data.GetData(GetType(ListView.SelectedListViewItemCollection)), ListView.SelectedListViewItemCollection)
+            Dim _SelectedItems As ListView.SelectedListViewItemCollection
+            _SelectedItems = CType(e.Data.GetData(GetType(ListView.SelectedListViewItemCollection)), ListView.SelectedListViewItemCollection)
 
             '外部プログラム順番入れ替え時処理
             'Listviewの順番入れ替え
             Dim _LvItemTarget As ListViewItem
             Dim _CloneItem As ListViewItem
-            For Each _LvItemTarget In _SelectdItems
+            For Each _LvItemTarget In _SelectedItems
                 _CloneItem = CType(_LvItemTarget.Clone, ListViewItem)
                 ' Mono's Clone copies the selection too; the copy must not go with the originals below.
                 _CloneItem.Selected = False
@@ -858,7 +858,7 @@ Partial Public Class Manager
                 Me.ListView.Items.Insert(_LvItemDrop.Index, _CloneItem)
 
             Next
-            For Each _LvItemTarget In _SelectdItems
+            For Each _LvItemTarget In _SelectedItems
                 _LvItemTarget.Remove()
             Next
 

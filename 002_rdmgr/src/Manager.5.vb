@@ -66,7 +66,7 @@ Partial Public Class Manager
         Me.g_tvNodeQueryRootTemp.Nodes.Clear()
 
         ' The temporary root was just cleared, so it only ever holds the latest search.
-        ' AddToFavoritFolder_Click reads that search as Nodes(0).
+        ' AddToFavoriteFolder_Click reads that search as Nodes(0).
         QueryStart(strQueryWord, Me.g_tvNodeQueryRootTemp)
         '検索コンボに「検索使用文字列」を登録
         bFind = False
@@ -294,8 +294,8 @@ EXIST_QUERY_WORD:
 
     End Function
 
-    Private Sub btnSizeCompaire_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
-        Handles btnSizeCompaire.Click
+    Private Sub btnSizeCompare_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+        Handles btnSizeCompare.Click
 
         If Me.TreeView.SelectedNode Is Nothing Then
             Me.ToolStripStatusLabel1.Text = "ツリーノードが選択されていません"
@@ -612,24 +612,24 @@ EXIST_QUERY_WORD:
 
     End Sub
 
-    Private Sub ToolStripMenuAddToFavorits_DropDownOpening(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuAddToFavorits.DropDownOpening
+    Private Sub ToolStripMenuAddToFavorites_DropDownOpening(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuAddToFavorites.DropDownOpening
 
         ' Rebuilt on every opening so the submenu matches the current favourite folders. Each
         ' item's Tag holds its target node.
-        Me.ToolStripMenuAddToFavorits.DropDownItems.Clear()
+        Me.ToolStripMenuAddToFavorites.DropDownItems.Clear()
 
         For Each tvNodeFav As TreeNode In Me.g_tvNodeQueryRoot.Nodes
 
             Dim tsFav As ToolStripMenuItem
-            tsFav = New ToolStripMenuItem(tvNodeFav.Text, Nothing, AddressOf AddToFavoritFolder_Click)
+            tsFav = New ToolStripMenuItem(tvNodeFav.Text, Nothing, AddressOf AddToFavoriteFolder_Click)
             tsFav.Tag = tvNodeFav
-            Me.ToolStripMenuAddToFavorits.DropDownItems.Add(tsFav)
+            Me.ToolStripMenuAddToFavorites.DropDownItems.Add(tsFav)
 
         Next
 
     End Sub
 
-    Private Sub AddToFavoritFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub AddToFavoriteFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         Dim tsMenuItem As ToolStripMenuItem = DirectCast(sender, ToolStripMenuItem)
         Dim tvNodeFav As TreeNode = DirectCast(tsMenuItem.Tag, TreeNode)
@@ -724,7 +724,7 @@ EXIST_QUERY_WORD:
         Program.MountDriveOnly = ExtProgSettingDlg.cbMountDriveOnly.Checked
         Program.IncludeExDrive = ExtProgSettingDlg.cbIncludeExDrive.Checked
 
-        Program.ProgarmKind = ExtProgSettingDlg.cmbProgKind.SelectedIndex
+        Program.ProgramKind = ExtProgSettingDlg.cmbProgKind.SelectedIndex
         Program.Program = ExtProgSettingDlg.txbProgram.Text
         Program.DisplayWindow = ExtProgSettingDlg.cbDisplayWindow.Checked
 
@@ -735,9 +735,9 @@ EXIST_QUERY_WORD:
             Program.m_listStrQueryWord.Add(strQueryWord)
         Next
 
-        Program.m_listPrams.Clear()
-        For Each ListViewItem As ListViewItem In ExtProgSettingDlg.ListViewPram.Items
-            Program.m_listPrams.Add(New cProgramParam(ListViewItem))
+        Program.m_listParams.Clear()
+        For Each ListViewItem As ListViewItem In ExtProgSettingDlg.ListViewParam.Items
+            Program.m_listParams.Add(New cProgramParam(ListViewItem))
         Next
 
     End Sub

@@ -33,7 +33,7 @@ Partial Class Manager
         Me.cbQueryWord = New System.Windows.Forms.ComboBox()
         Me.btnQuery = New System.Windows.Forms.Button()
         Me.cbIncludeBrokenDrive = New System.Windows.Forms.CheckBox()
-        Me.btnSizeCompaire = New System.Windows.Forms.Button()
+        Me.btnSizeCompare = New System.Windows.Forms.Button()
         Me.cbxPrograms = New System.Windows.Forms.ComboBox()
         Me.btnQueryEditer = New System.Windows.Forms.Button()
         Me.SplitContainer = New System.Windows.Forms.SplitContainer()
@@ -53,7 +53,7 @@ Partial Class Manager
         Me.LvToolStripMenuItemStartExplorer = New System.Windows.Forms.ToolStripMenuItem()
         Me.LvToolStripMenuItemNameCopy = New System.Windows.Forms.ToolStripMenuItem()
         Me.TvContextMenuStripQuery = New System.Windows.Forms.ContextMenuStrip(Me.components)
-        Me.ToolStripMenuAddToFavorits = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuAddToFavorites = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripMenuUpdateQuery = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripMenuDeleteQuery = New System.Windows.Forms.ToolStripMenuItem()
         Me.TvContextMenuStripQueryRoot = New System.Windows.Forms.ContextMenuStrip(Me.components)
@@ -102,7 +102,7 @@ Partial Class Manager
         Me.Panel1.Controls.Add(Me.cbQueryWord)
         Me.Panel1.Controls.Add(Me.btnQuery)
         Me.Panel1.Controls.Add(Me.cbIncludeBrokenDrive)
-        Me.Panel1.Controls.Add(Me.btnSizeCompaire)
+        Me.Panel1.Controls.Add(Me.btnSizeCompare)
         Me.Panel1.Controls.Add(Me.cbxPrograms)
         Me.Panel1.Controls.Add(Me.btnQueryEditer)
         Me.Panel1.Dock = System.Windows.Forms.DockStyle.Top
@@ -124,12 +124,12 @@ Partial Class Manager
         Me.cbIncludeBrokenDrive.Name = "cbIncludeBrokenDrive"
         Me.cbIncludeBrokenDrive.TabIndex = 2
         Me.cbIncludeBrokenDrive.Text = "壊れたドライブも検索"
-        Me.btnSizeCompaire.Location = New System.Drawing.Point(450, 5)
-        Me.btnSizeCompaire.Name = "btnSizeCompaire"
-        Me.btnSizeCompaire.Size = New System.Drawing.Size(80, 22)
-        Me.btnSizeCompaire.TabIndex = 3
-        Me.btnSizeCompaire.Text = "サイズ比較"
-        Me.ToolTip.SetToolTip(Me.btnSizeCompaire, "同じサイズのファイルだけを残します")
+        Me.btnSizeCompare.Location = New System.Drawing.Point(450, 5)
+        Me.btnSizeCompare.Name = "btnSizeCompare"
+        Me.btnSizeCompare.Size = New System.Drawing.Size(80, 22)
+        Me.btnSizeCompare.TabIndex = 3
+        Me.btnSizeCompare.Text = "サイズ比較"
+        Me.ToolTip.SetToolTip(Me.btnSizeCompare, "同じサイズのファイルだけを残します")
         Me.cbxPrograms.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cbxPrograms.Location = New System.Drawing.Point(540, 6)
         Me.cbxPrograms.Name = "cbxPrograms"
@@ -222,10 +222,10 @@ Partial Class Manager
         '
         'TvContextMenuStripQuery
         '
-        Me.TvContextMenuStripQuery.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuAddToFavorits, Me.ToolStripMenuUpdateQuery, Me.ToolStripMenuDeleteQuery})
+        Me.TvContextMenuStripQuery.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuAddToFavorites, Me.ToolStripMenuUpdateQuery, Me.ToolStripMenuDeleteQuery})
         Me.TvContextMenuStripQuery.Name = "TvContextMenuStripQuery"
-        Me.ToolStripMenuAddToFavorits.DropDownItems.Add("-")
-        Me.ToolStripMenuAddToFavorits.Text = "お気に入りに追加"
+        Me.ToolStripMenuAddToFavorites.DropDownItems.Add("-")
+        Me.ToolStripMenuAddToFavorites.Text = "お気に入りに追加"
         Me.ToolStripMenuUpdateQuery.Text = "再検索"
         Me.ToolStripMenuDeleteQuery.Text = "削除"
         '
@@ -293,5 +293,5 @@ Partial Class Manager
     Friend WithEvents ToolStripMenuItemOptions As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents HelpToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ContentsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents btnSizeCompaire As System.Windows.Forms.Button
+    Friend WithEvents btnSizeCompare As System.Windows.Forms.Button
 End Class

@@ -28,7 +28,7 @@ Partial Public Class Manager
     Friend WithEvents TvToolStripMenuExcludeQuery As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripMenuItemSaveTSV As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents TvContextMenuStripQuery As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents ToolStripMenuAddToFavorits As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuAddToFavorites As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents TvContextMenuStripQueryRoot As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents ToolStripMenuMakeNewFolder As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripMenuUpdateQuery As System.Windows.Forms.ToolStripMenuItem

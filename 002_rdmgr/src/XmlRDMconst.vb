@@ -18,7 +18,7 @@ Public Class XmlRDMconst
     ' Const Class
     Public Shared TAG_DRIVE As String = "DRIVE"
     Public Shared ATR_DRIVE_VOLUMENAME As String = "VolumeName"
-    Public Shared ATR_DRIVE_VOLUMNUMBER As String = "VolumeNumber"
+    Public Shared ATR_DRIVE_VOLUMENUMBER As String = "VolumeNumber"
     Public Shared ATR_DRIVE_DRIVETYPE As String = "DriveType"
     Public Shared ATR_DRIVE_DISKSPACE As String = "DiskSpace"
     Public Shared ATR_DRIVE_FREESPACE As String = "FreeSpace"
@@ -55,7 +55,7 @@ Public Class XmlRDMconst
     Public Shared TAG_QUERYITEM As String = "QUERYITEM"
     Public Shared ATR_QUERYITEM_ISFOLDER As String = "IsFolder"
     Public Shared ATR_QUERYITEM_VOLUMENAME As String = "VolumeName"
-    Public Shared ATR_QUERYITEM_VOLUMNUMBER As String = "VolumeNumber"
+    Public Shared ATR_QUERYITEM_VOLUMENUMBER As String = "VolumeNumber"
     Public Shared ATR_QUERYITEM_FILENAME As String = "FileName"
     Public Shared ATR_QUERYITEM_FILEFULLPATH As String = "FileFullPath"
     Public Shared ATR_QUERYITEM_FILESIZE As String = "FileSize"
@@ -101,7 +101,7 @@ End Class
         Public Shared HDD As Integer = 4
         Public Shared FD As Integer = 5
         Public Shared CD As Integer = 6
-        Public Shared FAVORITROOT As Integer = 7
+        Public Shared FAVORITEROOT As Integer = 7
         Public Shared HDD_BROKEN As Integer = 8
         Public Shared EXCLUDE_QUERY As Integer = 9
         Public Shared QUERY_WORD As Integer = 10
@@ -174,7 +174,7 @@ End Class
     '------------------------------------------------------------------------------------
     Friend Class cListViewStatus
         Private m_bSortDirection As Boolean
-        Private m_nSortColumIndex As Integer
+        Private m_nSortColumnIndex As Integer
         Private m_nCompareType As Integer
 
         Public m_listColumnHeader As List(Of ColumnHeader)
@@ -188,7 +188,7 @@ End Class
             m_listColumnType = New List(Of Integer)
             ' A new status sorts ascending on column 0 by string comparison.
             m_bSortDirection = ListViewSortConst.LV_COMPARER_ASC
-            m_nSortColumIndex = 0
+            m_nSortColumnIndex = 0
             m_nCompareType = ListViewSortConst.LV_COMPARER_STRING
         End Sub
 
@@ -206,10 +206,10 @@ End Class
 
         Public Property SortColumnIndex() As Integer
             Get
-                Return (m_nSortColumIndex)
+                Return (m_nSortColumnIndex)
             End Get
             Set(ByVal value As Integer)
-                m_nSortColumIndex = value
+                m_nSortColumnIndex = value
             End Set
         End Property
     End Class
@@ -270,7 +270,7 @@ End Class
             ' VolumeName, VolumeNumber, DriveType, DiskSpace, FreeSpace and DriveLetter are all
             ' required. DriveType and both sizes must parse as numbers or the conversion throws.
             m_strVolumeName = xmlNode.Attributes(XmlRDMconst.ATR_DRIVE_VOLUMENAME).Value.ToString
-            m_strVolumeNumber = xmlNode.Attributes(XmlRDMconst.ATR_DRIVE_VOLUMNUMBER).Value.ToString
+            m_strVolumeNumber = xmlNode.Attributes(XmlRDMconst.ATR_DRIVE_VOLUMENUMBER).Value.ToString
             ' Holds the System.IO.DriveType value as an integer, the same number the other
             ' constructor takes from DriveInfo, so m_DriveTypeName maps either source.
             m_nDriveType = CInt(xmlNode.Attributes(XmlRDMconst.ATR_DRIVE_DRIVETYPE).Value.ToString)
@@ -838,7 +838,7 @@ End Class
         Private m_nProgramKind As Integer
         Private m_strProgram As String
         Private m_bDisplayWindow As Boolean
-        Public m_listPrams As New List(Of cProgramParam)
+        Public m_listParams As New List(Of cProgramParam)
 
         '------------------------------------------------
         ' Initial
@@ -847,7 +847,7 @@ End Class
             m_strExtProgramName = Name
             m_strQueryFolderName = ""
             m_strXmlFile = ""
-            ' ProgramKind starts at -1, so code reading ProgarmKind must allow for it.
+            ' ProgramKind starts at -1, so code reading ProgramKind must allow for it.
             ' MountDriveOnly and IncludeExDrive start False and DisplayWindow starts True.
             m_nProgramKind = -1
             m_strProgram = ""
@@ -887,7 +887,7 @@ End Class
                     For Each elmParams In elm.ChildNodes
                         ' Each PARAM needs all four attributes that cProgramParam reads.
                         prog = New cProgramParam(elmParams)
-                        m_listPrams.Add(prog)
+                        m_listParams.Add(prog)
                     Next
                 End If
             Next
@@ -940,7 +940,7 @@ End Class
             End Set
         End Property
 
-        Public Property ProgarmKind() As Integer
+        Public Property ProgramKind() As Integer
             Get
                 Return (m_nProgramKind)
             End Get

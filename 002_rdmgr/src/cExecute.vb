@@ -8,27 +8,27 @@ Public Class cExecute
     ''' Cancelling any prompt returns False before the match file is written or any process starts.
     ''' </summary>
     Public Shared Function ExecExtProg(ByVal Program As cTreeExtProgram, window As IWin32Window, _
-                                       ByVal tvNodeFavorit As TreeNode, ByVal tvNodeComputer As TreeNode) As Boolean
+                                       ByVal tvNodeFavorite As TreeNode, ByVal tvNodeComputer As TreeNode) As Boolean
 
         ' The program kind 実行しない (index 2 in the edit dialog) means only the match file is
         ' written and nothing is started.
-        If Program.ProgarmKind = 2 Then
-            Return SaveXmlFile(Program, tvNodeFavorit, tvNodeComputer)
+        If Program.ProgramKind = 2 Then
+            Return SaveXmlFile(Program, tvNodeFavorite, tvNodeComputer)
         End If
 
-        Dim procstratinf As New System.Diagnostics.ProcessStartInfo()
+        Dim procStartInfo As New System.Diagnostics.ProcessStartInfo()
 
         '起動するファイルを指定する
-        procstratinf.FileName = Program.Program
+        procStartInfo.FileName = Program.Program
         '標準入力をリダイレクトしない
-        procstratinf.RedirectStandardInput = False
+        procStartInfo.RedirectStandardInput = False
         '標準出力をリダイレクトしない
-        procstratinf.RedirectStandardOutput = False
+        procStartInfo.RedirectStandardOutput = False
         'プロセス起動にシェルを利用するか
-        procstratinf.UseShellExecute = True
+        procStartInfo.UseShellExecute = True
 
         '窓を表示するか
-        procstratinf.CreateNoWindow = Not Program.DisplayWindow
+        procStartInfo.CreateNoWindow = Not Program.DisplayWindow
 
         Dim i As Integer
         Dim oProgramParam As cProgramParam
@@ -39,7 +39,7 @@ Public Class cExecute
         ' one space between parameters. A picked folder or file is put in double quotes, so Command
         ' "-o " and folder C:\My Files give -o "C:\My Files" and the path stays one argument; a
         ' drive root's closing backslash is doubled so that it does not escape the quote.
-        For Each oProgramParam In Program.m_listPrams
+        For Each oProgramParam In Program.m_listParams
             '引数をセットする
             If i > 0 Then
                 strExecParam = strExecParam & " "
@@ -84,17 +84,17 @@ Public Class cExecute
 
             i = i + 1
         Next
-        procstratinf.Arguments = strExecParam
+        procStartInfo.Arguments = strExecParam
 
         ' The match file is written before the process starts, so it is complete when the program
         ' begins.
-        If SaveXmlFile(Program, tvNodeFavorit, tvNodeComputer) = False Then
+        If SaveXmlFile(Program, tvNodeFavorite, tvNodeComputer) = False Then
             Return False
         End If
 
         Dim p As System.Diagnostics.Process
         Try
-            p = System.Diagnostics.Process.Start(procstratinf)
+            p = System.Diagnostics.Process.Start(procStartInfo)
             If p IsNot Nothing Then p.Dispose()
             Return True
         Catch ex As Exception
@@ -109,7 +109,7 @@ Public Class cExecute
     ''' it, and overwrites OutPutXmlFile.
     ''' </summary>
     Public Shared Function SaveXmlFile(ByVal Program As cTreeExtProgram, _
-                                       ByVal tvNodeFavorit As TreeNode, ByVal tvNodeComputer As TreeNode) As Boolean
+                                       ByVal tvNodeFavorite As TreeNode, ByVal tvNodeComputer As TreeNode) As Boolean
 
 
         Dim queryList As List(Of String)
@@ -132,9 +132,9 @@ Public Class cExecute
         ' texts become the patterns. If no category matches, the file holds only an empty DOC
         ' element.
         If Program.QueryFolderName <> "(検索フォルダの一部)" Then
-            For Each nodeFavoriteCategolly As TreeNode In tvNodeFavorit.Nodes
-                If nodeFavoriteCategolly.Text = Program.QueryFolderName Then
-                    For Each nodeFavoriteItem As TreeNode In nodeFavoriteCategolly.Nodes
+            For Each nodeFavoriteCategory As TreeNode In tvNodeFavorite.Nodes
+                If nodeFavoriteCategory.Text = Program.QueryFolderName Then
+                    For Each nodeFavoriteItem As TreeNode In nodeFavoriteCategory.Nodes
                         queryList.Add(nodeFavoriteItem.Text)
                     Next
                     Exit For

@@ -57,7 +57,7 @@ Public Class cTreeQueryItem
         ' Every attribute read here must be present. A missing attribute gives Nothing and the
         ' read throws.
         m_strVolumeName = xmlNode.Attributes(XmlRDMconst.ATR_QUERYITEM_VOLUMENAME).Value.ToString
-        m_strVolumeNumber = xmlNode.Attributes(XmlRDMconst.ATR_QUERYITEM_VOLUMNUMBER).Value.ToString
+        m_strVolumeNumber = xmlNode.Attributes(XmlRDMconst.ATR_QUERYITEM_VOLUMENUMBER).Value.ToString
         m_strFileFullPath = xmlNode.Attributes(XmlRDMconst.ATR_QUERYITEM_FILEFULLPATH).Value.ToString
         If m_strFileFullPath.Length >= 2 AndAlso m_strFileFullPath.Substring(1, 1) = ":" Then
             m_strFileFullPath = m_strFileFullPath.Substring(2)

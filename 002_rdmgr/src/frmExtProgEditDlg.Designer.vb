@@ -51,13 +51,13 @@ Partial Class frmExtProgEditDlg
         Me.txbName = New System.Windows.Forms.TextBox()
         Me.cbDisplayWindow = New System.Windows.Forms.CheckBox()
         Me.Label12 = New System.Windows.Forms.Label()
-        Me.ListViewPram = New System.Windows.Forms.ListView()
+        Me.ListViewParam = New System.Windows.Forms.ListView()
         Me.cmbParam = New System.Windows.Forms.ComboBox()
         Me.GroupBox2 = New System.Windows.Forms.GroupBox()
         Me.rbNumber = New System.Windows.Forms.RadioButton()
         Me.rbString = New System.Windows.Forms.RadioButton()
         Me.btnParamAdd = New System.Windows.Forms.Button()
-        Me.btnPramDel = New System.Windows.Forms.Button()
+        Me.btnParamDel = New System.Windows.Forms.Button()
         Me.Label11 = New System.Windows.Forms.Label()
         Me.txbPrompt = New System.Windows.Forms.TextBox()
         Me.txbCommand = New System.Windows.Forms.TextBox()
@@ -348,13 +348,13 @@ Partial Class frmExtProgEditDlg
         Me.Label12.TabIndex = 2
         Me.Label12.Text = "パラメータ"
         '
-        'ListViewPram
+        'ListViewParam
         '
-        Me.ListViewPram.Location = New System.Drawing.Point(128, 451)
-        Me.ListViewPram.Name = "ListViewPram"
-        Me.ListViewPram.Size = New System.Drawing.Size(424, 77)
-        Me.ListViewPram.TabIndex = 7
-        Me.ListViewPram.UseCompatibleStateImageBehavior = False
+        Me.ListViewParam.Location = New System.Drawing.Point(128, 451)
+        Me.ListViewParam.Name = "ListViewParam"
+        Me.ListViewParam.Size = New System.Drawing.Size(424, 77)
+        Me.ListViewParam.TabIndex = 7
+        Me.ListViewParam.UseCompatibleStateImageBehavior = False
         '
         'cmbParam
         '
@@ -407,14 +407,14 @@ Partial Class frmExtProgEditDlg
         Me.btnParamAdd.Text = "↓"
         Me.btnParamAdd.UseVisualStyleBackColor = True
         '
-        'btnPramDel
+        'btnParamDel
         '
-        Me.btnPramDel.Location = New System.Drawing.Point(183, 422)
-        Me.btnPramDel.Name = "btnPramDel"
-        Me.btnPramDel.Size = New System.Drawing.Size(49, 23)
-        Me.btnPramDel.TabIndex = 4
-        Me.btnPramDel.Text = "削除"
-        Me.btnPramDel.UseVisualStyleBackColor = True
+        Me.btnParamDel.Location = New System.Drawing.Point(183, 422)
+        Me.btnParamDel.Name = "btnParamDel"
+        Me.btnParamDel.Size = New System.Drawing.Size(49, 23)
+        Me.btnParamDel.TabIndex = 4
+        Me.btnParamDel.Text = "削除"
+        Me.btnParamDel.UseVisualStyleBackColor = True
         '
         'Label11
         '
@@ -469,9 +469,9 @@ Partial Class frmExtProgEditDlg
         Me.Controls.Add(Me.txbCommand)
         Me.Controls.Add(Me.txbPrompt)
         Me.Controls.Add(Me.GroupBox2)
-        Me.Controls.Add(Me.ListViewPram)
+        Me.Controls.Add(Me.ListViewParam)
         Me.Controls.Add(Me.cbDisplayWindow)
-        Me.Controls.Add(Me.btnPramDel)
+        Me.Controls.Add(Me.btnParamDel)
         Me.Controls.Add(Me.btnParamAdd)
         Me.Controls.Add(Me.GroupBox1)
         Me.Controls.Add(Me.btnExecute)
@@ -532,13 +532,13 @@ Partial Class frmExtProgEditDlg
     Friend WithEvents btnQueryWordDel As System.Windows.Forms.Button
     Friend WithEvents cbDisplayWindow As System.Windows.Forms.CheckBox
     Friend WithEvents Label12 As System.Windows.Forms.Label
-    Friend WithEvents ListViewPram As System.Windows.Forms.ListView
+    Friend WithEvents ListViewParam As System.Windows.Forms.ListView
     Friend WithEvents cmbParam As System.Windows.Forms.ComboBox
     Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
     Friend WithEvents rbNumber As System.Windows.Forms.RadioButton
     Friend WithEvents rbString As System.Windows.Forms.RadioButton
     Friend WithEvents btnParamAdd As System.Windows.Forms.Button
-    Friend WithEvents btnPramDel As System.Windows.Forms.Button
+    Friend WithEvents btnParamDel As System.Windows.Forms.Button
     Friend WithEvents Label11 As System.Windows.Forms.Label
     Friend WithEvents txbPrompt As System.Windows.Forms.TextBox
     Friend WithEvents txbCommand As System.Windows.Forms.TextBox

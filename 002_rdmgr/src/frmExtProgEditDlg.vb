@@ -77,7 +77,7 @@ Public Class frmExtProgEditDlg
         Me.cmbParam.Items.Add("(フォルダ選択)")
         Me.cmbParam.Items.Add("(ファイル選択)")
 
-        With Me.ListViewPram
+        With Me.ListViewParam
             .View = System.Windows.Forms.View.Details
             .Columns.Add("No", 40, HorizontalAlignment.Right)
             .Columns.Add("コマンド", 100, HorizontalAlignment.Left)
@@ -107,7 +107,7 @@ Public Class frmExtProgEditDlg
         txbXmlFile.Text = m_Program.OutPutXmlFile
         ' The index follows the order added above: 0 バッチ, 1 Window, 2 実行しない. Saving at Execute
         ' uses the same index, so the order must not change.
-        cmbProgKind.SelectedIndex = m_Program.ProgarmKind
+        cmbProgKind.SelectedIndex = m_Program.ProgramKind
         txbProgram.Text = m_Program.Program
         cbDisplayWindow.Checked = m_Program.DisplayWindow
         cbIncludeExDrive.Checked = m_Program.IncludeExDrive
@@ -117,9 +117,9 @@ Public Class frmExtProgEditDlg
             Me.lbxQueryWord.Items.Add(strQueryWord)
         Next
 
-        For Each programParam As cProgramParam In m_Program.m_listPrams
+        For Each programParam As cProgramParam In m_Program.m_listParams
             Dim item As System.Windows.Forms.ListViewItem
-            With Me.ListViewPram
+            With Me.ListViewParam
                 ' The No column is 1-based and rebuilt after deletions.
                 item = .Items.Add(.Items.Count + 1)
                 item.SubItems.Add(programParam.Command)
@@ -205,7 +205,7 @@ Public Class frmExtProgEditDlg
         End If
 
         Dim item As System.Windows.Forms.ListViewItem
-        With Me.ListViewPram
+        With Me.ListViewParam
             item = .Items.Add(.Items.Count + 1)
             item.SubItems.Add(txbCommand.Text)
             item.SubItems.Add(cmbParam.Text)
@@ -225,16 +225,16 @@ Public Class frmExtProgEditDlg
 
     End Sub
 
-    Private Sub btnPramDel_Click(sender As System.Object, e As System.EventArgs) Handles btnPramDel.Click
+    Private Sub btnParamDel_Click(sender As System.Object, e As System.EventArgs) Handles btnParamDel.Click
         Dim i As Integer
 
-        For Each item As System.Windows.Forms.ListViewItem In ListViewPram.SelectedItems
+        For Each item As System.Windows.Forms.ListViewItem In ListViewParam.SelectedItems
             item.Remove()
         Next
 
         ' Renumber so No stays 1..n without gaps after rows are removed.
-        For i = 0 To ListViewPram.Items.Count - 1
-            ListViewPram.Items.Item(i).Text = i + 1
+        For i = 0 To ListViewParam.Items.Count - 1
+            ListViewParam.Items.Item(i).Text = i + 1
         Next
     End Sub
 
@@ -286,7 +286,7 @@ Public Class frmExtProgEditDlg
         Program.OutPutXmlFile = Me.txbXmlFile.Text
         Program.MountDriveOnly = Me.cbMountDriveOnly.Checked
         Program.IncludeExDrive = Me.cbIncludeExDrive.Checked
-        Program.ProgarmKind = Me.cmbProgKind.SelectedIndex
+        Program.ProgramKind = Me.cmbProgKind.SelectedIndex
         Program.Program = Me.txbProgram.Text
         Program.DisplayWindow = Me.cbDisplayWindow.Checked
 
@@ -294,10 +294,10 @@ Public Class frmExtProgEditDlg
             Program.m_listStrQueryWord.Add(strQueryWord)
         Next
 
-        For Each item As System.Windows.Forms.ListViewItem In Me.ListViewPram.Items
+        For Each item As System.Windows.Forms.ListViewItem In Me.ListViewParam.Items
             ' Each row carries its subitems in column order: No, command, parameter, type, prompt.
             Dim cProgramParam As New cProgramParam(item)
-            Program.m_listPrams.Add(cProgramParam)
+            Program.m_listParams.Add(cProgramParam)
         Next
 
         Dim Manager As Manager = Me.Owner

@@ -36,13 +36,13 @@ Public Class ExportCompareTests
         Try
             Dim strMessage As String = Nothing
             OnMessageBox(DialogResult.OK, Sub(s) strMessage = s)
-            form.btnSizeCompaire.PerformClick()
+            form.btnSizeCompare.PerformClick()
             Assert.Equal("サイズ比較は検索結果に対してのみ有効です。", strMessage)
 
             form.cbQueryWord.Text = "\.(mp3|txt|bin)$"
             form.btnQuery.PerformClick()
             Assert.Equal(6, form.ListView.Items.Count)
-            form.btnSizeCompaire.PerformClick()
+            form.btnSizeCompare.PerformClick()
 
             Dim sizes As String() = form.ListView.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(4).Text).ToArray()
             Assert.Equal(New String() {"200", "200", "1,500", "1,500"}, sizes)

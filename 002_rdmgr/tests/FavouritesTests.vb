@@ -20,9 +20,9 @@ Public Class FavouritesTests
         form.cbQueryWord.Text = "song"
         form.btnQuery.PerformClick()
         RightClick(form, form.TreeView.Nodes(1).Nodes(0))
-        form.ToolStripMenuAddToFavorits.ShowDropDown()
-        Assert.Equal(New String() {"音楽", "文書", "ゲーム"}, form.ToolStripMenuAddToFavorits.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray())
-        form.ToolStripMenuAddToFavorits.DropDownItems(2).PerformClick()
+        form.ToolStripMenuAddToFavorites.ShowDropDown()
+        Assert.Equal(New String() {"音楽", "文書", "ゲーム"}, form.ToolStripMenuAddToFavorites.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray())
+        form.ToolStripMenuAddToFavorites.DropDownItems(2).PerformClick()
         Assert.Equal(New String() {"song"}, Texts(nodeFolder))
         Assert.Same(nodeFolder.Nodes(0), form.TreeView.SelectedNode)
         Assert.Equal(New String() {"song.mp3"}, Rows(form).ToArray())
@@ -30,7 +30,7 @@ Public Class FavouritesTests
         ' The same word again asks before it searches again.
         Dim strAsked As String = Nothing
         OnMessageBox(DialogResult.Yes, Sub(s) strAsked = s)
-        form.ToolStripMenuAddToFavorits.DropDownItems(2).PerformClick()
+        form.ToolStripMenuAddToFavorites.DropDownItems(2).PerformClick()
         Assert.Equal("同じ検索文字列があります。再検索しますか？", strAsked)
         Assert.Equal(1, nodeFolder.Nodes.Count)
 
