@@ -186,10 +186,10 @@ Partial Public Class Manager
         Dim tvNodeChild As TreeNode
 
         For Each tvNodeChild In tvNodeParent.Nodes
-            Dim QueryFolder As cTreeQuery = CType(tvNodeChild.Tag, cTreeQuery)
+            Dim Query As cTreeQuery = CType(tvNodeChild.Tag, cTreeQuery)
 
             ' -1 appends each query in tree order.
-            AddLvItem(-1, QueryFolder, tvNodeChild)
+            AddLvItem(-1, Query, tvNodeChild)
         Next
 
         Me.ToolStripStatusLabel1.Text = CStr(tvNodeParent.Nodes.Count) + "個の検索文字列"

@@ -299,14 +299,14 @@ Partial Public Class Manager
 
     Private Function MakeTreeViewFromCatalog(ByVal tvNodeParent As TreeNode, ByVal xmlNodeParent As XmlElement) As Boolean
 
-        Dim Value_String As String
+        Dim strNodeText As String
         Dim tvNode As TreeNode
         Dim xmlNode As XmlNode
         Dim treeDrive As cTreeDrive
         Dim strDriveLetter As String
-        Dim strDriveNumber As String
-        Dim strVolumeNumbers() As String
         Dim strVolumeNumber As String
+        Dim strDriveRoots() As String
+        Dim strDriveRoot As String
         Dim tvNodeInsertPosition As TreeNode
 
         For Each xmlNode In xmlNodeParent.ChildNodes
@@ -314,22 +314,22 @@ Partial Public Class Manager
                 Case XmlRDMconst.TAG_DRIVE
                     treeDrive = New cTreeDrive(xmlNode)
                     'ドライブレター取得
-                    strVolumeNumbers = System.IO.Directory.GetLogicalDrives
+                    strDriveRoots = System.IO.Directory.GetLogicalDrives
                     strDriveLetter = ""
-                    For Each strVolumeNumber In strVolumeNumbers
+                    For Each strDriveRoot In strDriveRoots
                         ' Any exception from WMI only skips that letter. If no letter matches,
                         ' DriveLetter stays empty and Mount is not set here.
                         Try
                             ' GetLogicalDrives returns roots such as "C:\"; the Win32_LogicalDisk
                             ' key takes "C:" without the backslash.
-                            Dim driveName As String = strVolumeNumber.Substring(0, 2)
+                            Dim driveName As String = strDriveRoot.Substring(0, 2)
                             ' The catalogue identifies a drive by its VolumeSerialNumber, not by
                             ' its letter, so a drive is still recognised when Windows gives it
                             ' another letter.
                             Dim props As New ManagementObject("Win32_LogicalDisk=""" & driveName & """")
-                            strDriveNumber = props.Properties("VolumeSerialNumber").Value
+                            strVolumeNumber = props.Properties("VolumeSerialNumber").Value
                             props.Dispose()
-                            If strDriveNumber = treeDrive.VolumeNumber Then
+                            If strVolumeNumber = treeDrive.VolumeNumber Then
                                 strDriveLetter = driveName
                                 treeDrive.Mount = True
                                 Exit For
@@ -346,17 +346,17 @@ Partial Public Class Manager
                     tvNodeInsertPosition = SearchTvNodeDriveInsertPos(treeDrive, tvNodeParent)
 
                     If treeDrive.Mount Then
-                        Value_String = treeDrive.VolumeName & " (" & treeDrive.DriveLetter & ") - "
+                        strNodeText = treeDrive.VolumeName & " (" & treeDrive.DriveLetter & ") - "
                         ' Free space is shown in units of 1024^3 bytes with two decimals. For
                         ' example, 53687091200 bytes gives "50.00GB" and 1610612736000 gives
                         ' "1,500.00GB".
-                        Value_String = Value_String & Format(treeDrive.FreeSpace / 1024 ^ 3, "#,##0.00") & "GB"
+                        strNodeText = strNodeText & Format(treeDrive.FreeSpace / 1024 ^ 3, "#,##0.00") & "GB"
                     Else
-                        Value_String = treeDrive.VolumeName
-                        Value_String = Value_String & " - "
-                        Value_String = Value_String & Format(treeDrive.FreeSpace / 1024 ^ 3, "#,##0.00") & "GB"
+                        strNodeText = treeDrive.VolumeName
+                        strNodeText = strNodeText & " - "
+                        strNodeText = strNodeText & Format(treeDrive.FreeSpace / 1024 ^ 3, "#,##0.00") & "GB"
                     End If
-                    tvNode = New TreeNode(Value_String)
+                    tvNode = New TreeNode(strNodeText)
                     If tvNodeInsertPosition Is Nothing Then
                         tvNodeParent.Nodes.Add(tvNode)
                     Else
@@ -370,8 +370,8 @@ Partial Public Class Manager
 
                 Case XmlRDMconst.TAG_FOLDER
                     Dim treeFolder As New cTreeFolder(xmlNode)
-                    Value_String = treeFolder.FolderName
-                    tvNode = New TreeNode(Value_String)
+                    strNodeText = treeFolder.FolderName
+                    tvNode = New TreeNode(strNodeText)
                     ' Only older catalogues place folders through SearchTvNodeFolderInsertPos;
                     ' version 2.0 files keep the order of the XML.
                     If g_bCompatible = True Then
@@ -385,7 +385,7 @@ Partial Public Class Manager
                     Else
                         ' Nodes.Add(String) creates its own node, so the node built above is
                         ' discarded on this path.
-                        tvNode = tvNodeParent.Nodes.Add(Value_String)
+                        tvNode = tvNodeParent.Nodes.Add(strNodeText)
                     End If
                     tvNode.Tag = treeFolder
                     MakeTreeViewFromCatalog(tvNode, xmlNode)
@@ -424,14 +424,14 @@ Partial Public Class Manager
         Dim tvNodeChild As TreeNode
         Dim treeQuery As cTreeQuery
         Dim xmlNodeQuery As XmlElement
-        Dim Value_String As String
+        Dim strNodeText As String
 
         ' Enumerating an XmlElement walks its child nodes and casts each one to XmlElement. Only
         ' element children are allowed, and a comment node would throw InvalidCastException.
         For Each xmlNodeQuery In xmlNodeParent
             treeQuery = New cTreeQuery(xmlNodeQuery)
-            Value_String = treeQuery.QueryText
-            tvNodeChild = tvNodeParent.Nodes.Add(Value_String)
+            strNodeText = treeQuery.QueryText
+            tvNodeChild = tvNodeParent.Nodes.Add(strNodeText)
             tvNodeChild.Tag = treeQuery
             tvNodeChild.ImageIndex = TvImg.QUERY_WORD
             tvNodeChild.SelectedImageIndex = TvImg.QUERY_WORD
@@ -449,7 +449,7 @@ Partial Public Class Manager
         Dim xmlElement As XmlElement
         Dim xmlNodeSub As XmlElement
         Dim strFolderName As String
-        Dim Value_String As String
+        Dim strNodeText As String
 
         ' Each child is a query folder and must carry the folder name attribute.
         For Each xmlElement In xmlNodeParent
@@ -462,8 +462,8 @@ Partial Public Class Manager
 
             For Each xmlNodeSub In xmlElement
                 treeQuery = New cTreeQuery(xmlNodeSub)
-                Value_String = treeQuery.QueryText
-                tvNodeChild = tvNodeQueryFolder.Nodes.Add(Value_String)
+                strNodeText = treeQuery.QueryText
+                tvNodeChild = tvNodeQueryFolder.Nodes.Add(strNodeText)
                 tvNodeChild.Tag = treeQuery
                 tvNodeChild.ImageIndex = TvImg.QUERY_WORD
                 tvNodeChild.SelectedImageIndex = TvImg.QUERY_WORD
@@ -600,9 +600,9 @@ Partial Public Class Manager
             Return Nothing
         End If
 
-        Dim Value_String As String = treeDrive.VolumeName & " (" & treeDrive.DriveLetter & ") - "
-        Value_String = Value_String & Format(treeDrive.FreeSpace / 1024 ^ 3, "#,##0.00") & "GB"
-        Dim tvNode As New TreeNode(Value_String)
+        Dim strNodeText As String = treeDrive.VolumeName & " (" & treeDrive.DriveLetter & ") - "
+        strNodeText = strNodeText & Format(treeDrive.FreeSpace / 1024 ^ 3, "#,##0.00") & "GB"
+        Dim tvNode As New TreeNode(strNodeText)
         tvNode.Tag = treeDrive
 
         Try

@@ -15,7 +15,7 @@ Partial Public Class Manager
     Private g_mouseDownPoint As Point               'マウスが押されたときの座標
 
     'TreeNode型のフィールド
-    Private g_tvNodeQueryRootTemp As TreeNode       'お気に入りの検索 Root
+    Private g_tvNodeQueryRootTemp As TreeNode       '最新の検索 Root
 
     'Integer型フィールド
 

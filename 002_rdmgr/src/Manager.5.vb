@@ -398,12 +398,12 @@ EXIST_QUERY_WORD:
 
     End Sub
 
-    Private Sub btnQueryEditer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnQueryEditer.Click
+    Private Sub btnRunPlugin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRunPlugin.Click
 
         For Each p As IPlugin In plugins
             ' The first plug-in whose Name equals the combo text exactly is run. Nothing runs when
             ' there is no match.
-            If cbxPrograms.Text = p.Name Then
+            If cbxPlugins.Text = p.Name Then
                 p.Run()
                 Exit Sub
             End If
@@ -428,8 +428,8 @@ EXIST_QUERY_WORD:
 
         If LvItem Is Nothing Then Exit Sub
 
-        Dim driveLetter As String
-        Dim strSearchText As String = "ドライブがマウントされていません。"
+        Dim strFolderPath As String
+        Dim strNotMounted As String = "ドライブがマウントされていません。"
 
         Dim LvItemInfo As cLvItem
 
@@ -439,13 +439,13 @@ EXIST_QUERY_WORD:
             Dim driveInfo As cTreeDrive = DirectCast(LvItemInfo.tvNodeParent.Tag, cTreeDrive)
 
             If driveInfo.Mount = False Then
-                MsgBox(strSearchText, MsgBoxStyle.Exclamation, "エラー")
+                MsgBox(strNotMounted, MsgBoxStyle.Exclamation, "エラー")
                 Exit Sub
             End If
 
             ' The trailing backslash makes "D:" the drive root. A bare "D:" would mean the current
             ' directory on that drive.
-            driveLetter = driveInfo.DriveLetter & "\"
+            strFolderPath = driveInfo.DriveLetter & "\"
 
         ElseIf LvItem.Tag IsNot Nothing Then
 
@@ -456,23 +456,23 @@ EXIST_QUERY_WORD:
             Dim driveInfo As cTreeDrive = GetDriveInfo(tvFolderNode)
             '見つからない　＝　Broken な USBデバイス　のためマウントされていない
             If driveInfo.Mount = False Then
-                MsgBox(strSearchText, MsgBoxStyle.Exclamation, "エラー")
+                MsgBox(strNotMounted, MsgBoxStyle.Exclamation, "エラー")
                 Exit Sub
             End If
 
             Dim tFolder As cTreeFolder = DirectCast(tvFolderNode.Tag, cTreeFolder)
 
-            driveLetter = tFolder.FolderFullName
+            strFolderPath = tFolder.FolderFullName
 
         Else
 
             If Me.g_ListViewType = ListViewType.QueryItems Then
                 ' An empty column 2 is taken as an unmounted drive.
                 If LvItem.SubItems(2).Text.Length = 0 Then
-                    MsgBox(strSearchText, MsgBoxStyle.Exclamation, "エラー")
+                    MsgBox(strNotMounted, MsgBoxStyle.Exclamation, "エラー")
                     Exit Sub
                 End If
-                driveLetter = LvItem.SubItems(2).Text & LvItem.SubItems(3).Text
+                strFolderPath = LvItem.SubItems(2).Text & LvItem.SubItems(3).Text
 
             End If
 
@@ -485,21 +485,21 @@ EXIST_QUERY_WORD:
                 Dim tvNodeCurrent As TreeNode = Me.TreeView.SelectedNode
 
                 If Drive.Mount = False Then
-                    MsgBox(strSearchText, MsgBoxStyle.Exclamation, "エラー")
+                    MsgBox(strNotMounted, MsgBoxStyle.Exclamation, "エラー")
                     Exit Sub
                 End If
 
 
                 'cTreeQuery のファイル検索の場合　ドライブルートが表示される
                 If TypeOf tvNodeCurrent.Tag Is cTreeDrive Then
-                    driveLetter = Drive.DriveLetter
+                    strFolderPath = Drive.DriveLetter
                 Else
                     Dim tFolder As cTreeFolder = DirectCast(tvNodeCurrent.Tag, cTreeFolder)
-                    driveLetter = tFolder.FolderFullName
+                    strFolderPath = tFolder.FolderFullName
                 End If
 
                 ' Length 2 is a bare drive such as "D:".
-                If driveLetter.Length = 2 Then driveLetter = driveLetter & "\"
+                If strFolderPath.Length = 2 Then strFolderPath = strFolderPath & "\"
 
             End If
 
@@ -507,9 +507,9 @@ EXIST_QUERY_WORD:
 
         Try
             ' The "/e," switch opens Explorer with its folder tree pane.
-            Process.Start("EXPLORER.EXE", "/e," & driveLetter)
+            Process.Start("EXPLORER.EXE", "/e," & strFolderPath)
         Catch ex As Exception
-            MsgBox("起動に失敗しました。" & vbCrLf & driveLetter)
+            MsgBox("起動に失敗しました。" & vbCrLf & strFolderPath)
         End Try
 
     End Sub
@@ -558,9 +558,9 @@ EXIST_QUERY_WORD:
         ' text is removed as well.
         If Me.g_tvNodeFocus.Parent Is Me.TreeView.SelectedNode Then
             'アクティブな状態なら　Listview も確認
-            For Each tvLvItem As ListViewItem In Me.ListView.Items
-                If Me.g_tvNodeFocus.Text = tvLvItem.Text Then
-                    tvLvItem.Remove()
+            For Each lvItem As ListViewItem In Me.ListView.Items
+                If Me.g_tvNodeFocus.Text = lvItem.Text Then
+                    lvItem.Remove()
                     Exit For
                 End If
             Next
@@ -670,9 +670,9 @@ EXIST_QUERY_WORD:
 
         If Me.g_tvNodeFocus.Parent Is Me.TreeView.SelectedNode Then
             'アクティブな状態なら　Listview も確認
-            For Each tvLvItem As ListViewItem In Me.ListView.Items
-                If Me.g_tvNodeFocus.Text = tvLvItem.Text Then
-                    tvLvItem.Remove()
+            For Each lvItem As ListViewItem In Me.ListView.Items
+                If Me.g_tvNodeFocus.Text = lvItem.Text Then
+                    lvItem.Remove()
                     Exit For
                 End If
             Next
@@ -694,7 +694,7 @@ EXIST_QUERY_WORD:
 
 #Region "コンテキストメニュー ListView 外部プログラムルートノード"
 
-    Private Sub ToolStripMenuItemExtProgAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuExtProgAdd.Click
+    Private Sub ToolStripMenuExtProgAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuExtProgAdd.Click
 
         Dim dlg As frmExtProgEditDlg = New frmExtProgEditDlg(Nothing)
         If dlg.ShowDialog(Me) = DialogResult.OK Then

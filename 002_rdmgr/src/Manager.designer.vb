@@ -34,8 +34,8 @@ Partial Class Manager
         Me.btnQuery = New System.Windows.Forms.Button()
         Me.cbIncludeBrokenDrive = New System.Windows.Forms.CheckBox()
         Me.btnSizeCompare = New System.Windows.Forms.Button()
-        Me.cbxPrograms = New System.Windows.Forms.ComboBox()
-        Me.btnQueryEditer = New System.Windows.Forms.Button()
+        Me.cbxPlugins = New System.Windows.Forms.ComboBox()
+        Me.btnRunPlugin = New System.Windows.Forms.Button()
         Me.SplitContainer = New System.Windows.Forms.SplitContainer()
         Me.TreeView = New System.Windows.Forms.TreeView()
         Me.TreeNodeImageList = New System.Windows.Forms.ImageList(Me.components)
@@ -103,8 +103,8 @@ Partial Class Manager
         Me.Panel1.Controls.Add(Me.btnQuery)
         Me.Panel1.Controls.Add(Me.cbIncludeBrokenDrive)
         Me.Panel1.Controls.Add(Me.btnSizeCompare)
-        Me.Panel1.Controls.Add(Me.cbxPrograms)
-        Me.Panel1.Controls.Add(Me.btnQueryEditer)
+        Me.Panel1.Controls.Add(Me.cbxPlugins)
+        Me.Panel1.Controls.Add(Me.btnRunPlugin)
         Me.Panel1.Dock = System.Windows.Forms.DockStyle.Top
         Me.Panel1.Name = "Panel1"
         Me.Panel1.Size = New System.Drawing.Size(784, 32)
@@ -130,17 +130,17 @@ Partial Class Manager
         Me.btnSizeCompare.TabIndex = 3
         Me.btnSizeCompare.Text = "サイズ比較"
         Me.ToolTip.SetToolTip(Me.btnSizeCompare, "同じサイズのファイルだけを残します")
-        Me.cbxPrograms.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cbxPrograms.Location = New System.Drawing.Point(540, 6)
-        Me.cbxPrograms.Name = "cbxPrograms"
-        Me.cbxPrograms.Size = New System.Drawing.Size(160, 20)
-        Me.cbxPrograms.TabIndex = 4
-        Me.btnQueryEditer.Location = New System.Drawing.Point(706, 5)
-        Me.btnQueryEditer.Name = "btnQueryEditer"
-        Me.btnQueryEditer.Size = New System.Drawing.Size(60, 22)
-        Me.btnQueryEditer.TabIndex = 5
-        Me.btnQueryEditer.Text = "実行"
-        Me.ToolTip.SetToolTip(Me.btnQueryEditer, "選んだプラグインを実行します")
+        Me.cbxPlugins.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cbxPlugins.Location = New System.Drawing.Point(540, 6)
+        Me.cbxPlugins.Name = "cbxPlugins"
+        Me.cbxPlugins.Size = New System.Drawing.Size(160, 20)
+        Me.cbxPlugins.TabIndex = 4
+        Me.btnRunPlugin.Location = New System.Drawing.Point(706, 5)
+        Me.btnRunPlugin.Name = "btnRunPlugin"
+        Me.btnRunPlugin.Size = New System.Drawing.Size(60, 22)
+        Me.btnRunPlugin.TabIndex = 5
+        Me.btnRunPlugin.Text = "実行"
+        Me.ToolTip.SetToolTip(Me.btnRunPlugin, "選んだプラグインを実行します")
         '
         'SplitContainer
         '

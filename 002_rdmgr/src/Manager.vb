@@ -44,7 +44,7 @@ Partial Public Class Manager
     Friend WithEvents RightToolStripPanel As System.Windows.Forms.ToolStripPanel
     Friend WithEvents LeftToolStripPanel As System.Windows.Forms.ToolStripPanel
     Friend WithEvents ContentPanel As System.Windows.Forms.ToolStripContentPanel
-    Friend WithEvents btnQueryEditer As System.Windows.Forms.Button
+    Friend WithEvents btnRunPlugin As System.Windows.Forms.Button
     Friend WithEvents btnQuery As System.Windows.Forms.Button
     Friend WithEvents cbQueryWord As System.Windows.Forms.ComboBox
     Friend WithEvents StatusStrip As System.Windows.Forms.StatusStrip
@@ -56,7 +56,7 @@ Partial Public Class Manager
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents TvContextMenuStripExtProg As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents ToolStripMenuExtProgAdd As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents cbxPrograms As System.Windows.Forms.ComboBox
+    Friend WithEvents cbxPlugins As System.Windows.Forms.ComboBox
     Friend WithEvents LvContextMenuStripExtProg As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents ToolStripMenuExProgEdit As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripMenuExtProgDel As System.Windows.Forms.ToolStripMenuItem
@@ -195,12 +195,12 @@ Partial Public Class Manager
                         Dim plugin As IPlugin = CType(Activator.CreateInstance(typePlugin), IPlugin)
                         plugin.Host = Me
                         listPlugins.Add(plugin)
-                        cbxPrograms.Items.Add(plugin.Name)
+                        cbxPlugins.Items.Add(plugin.Name)
                     End If
                 Next
             Next
         End If
-        If cbxPrograms.Items.Count > 0 Then cbxPrograms.SelectedIndex = 0
+        If cbxPlugins.Items.Count > 0 Then cbxPlugins.SelectedIndex = 0
 
         plugins = listPlugins.ToArray()
 
@@ -300,9 +300,9 @@ Partial Public Class Manager
 
         Me.AddDriveToolStripMenuItem.DropDownItems.Clear()
 
-        For Each strVolumeNumber As String In System.IO.Directory.GetLogicalDrives
+        For Each strDriveRoot As String In System.IO.Directory.GetLogicalDrives
             Try
-                Dim driveName As String = strVolumeNumber.Substring(0, 2)
+                Dim driveName As String = strDriveRoot.Substring(0, 2)
                 If CType(GetDriveType(driveName), DriveType) = DriveType.Removable AndAlso Not IsRemovableDrive(driveName) Then
                     Continue For
                 End If

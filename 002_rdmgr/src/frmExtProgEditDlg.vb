@@ -131,7 +131,7 @@ Public Class frmExtProgEditDlg
 
     End Sub
 
-    Private Sub cbxQueryFolder_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cmbQueryFolder.SelectedIndexChanged
+    Private Sub cmbQueryFolder_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cmbQueryFolder.SelectedIndexChanged
         If cmbQueryFolder.SelectedIndex = 0 Then
             lbxQueryWord.Enabled = True
             cmbFilterQueryFolder.Enabled = True
@@ -146,7 +146,7 @@ Public Class frmExtProgEditDlg
 
     End Sub
 
-    Private Sub cbxFilterQueryFolder_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cmbFilterQueryFolder.SelectedIndexChanged
+    Private Sub cmbFilterQueryFolder_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cmbFilterQueryFolder.SelectedIndexChanged
         Dim Manager As Manager = Me.Owner
 
         cmbFilterQueryWord.Items.Clear()
@@ -302,12 +302,12 @@ Public Class frmExtProgEditDlg
 
         Dim Manager As Manager = Me.Owner
 
-        ' The root order of the Manager tree must hold: query root at index 0 and detail root at
+        ' The root order of the Manager tree must hold: the computer at index 0 and the favourites at
         ' index 2.
-        Dim nodeQueryRoot As System.Windows.Forms.TreeNode = Manager.TreeView.Nodes().Item(0)
-        Dim nodeDetailRoot As System.Windows.Forms.TreeNode = Manager.TreeView.Nodes().Item(2)
+        Dim nodeComputer As System.Windows.Forms.TreeNode = Manager.TreeView.Nodes().Item(0)
+        Dim nodeFavoriteRoot As System.Windows.Forms.TreeNode = Manager.TreeView.Nodes().Item(2)
 
-        cExecute.ExecExtProg(Program, Me, nodeDetailRoot, nodeQueryRoot)
+        cExecute.ExecExtProg(Program, Me, nodeFavoriteRoot, nodeComputer)
 
     End Sub
 

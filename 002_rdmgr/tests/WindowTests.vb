@@ -82,8 +82,8 @@ Public Class WindowTests
     Public Sub ExamplePluginIsListedAndRunsThroughTheHost()
         Dim form As Manager = StartManager(Catalogs.Version2)
         Try
-            Assert.Equal("表示中の行数", form.cbxPrograms.Text)
-            form.btnQueryEditer.PerformClick()
+            Assert.Equal("表示中の行数", form.cbxPlugins.Text)
+            form.btnRunPlugin.PerformClick()
             Assert.Equal("3行を表示しています", form.ToolStripStatusLabel1.Text)
         Finally
             form.Close()
