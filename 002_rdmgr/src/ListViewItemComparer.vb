@@ -29,23 +29,20 @@ Class ListViewItemComparer
         m_col = column
         m_Direction = Direction
     End Sub
-    ''' <summary>
-    ''' The value is typed as Object, and the setter throws if it cannot be converted to Boolean.
-    ''' </summary>
-    Public Property Direction() As Object
+    Public Property Direction() As Boolean
         Get
-            Direction = m_Direction
+            Return m_Direction
         End Get
-        Set(ByVal value As Object)
-            m_Direction = CType(value, Boolean)
+        Set(ByVal value As Boolean)
+            m_Direction = value
         End Set
     End Property
-    Public Property Type() As Object
+    Public Property Type() As Integer
         Get
-            Type = m_Type
+            Return m_Type
         End Get
-        Set(ByVal value As Object)
-            m_Type = CType(value, Integer)
+        Set(ByVal value As Integer)
+            m_Type = value
         End Set
     End Property
 

@@ -305,13 +305,13 @@ Partial Public Class Manager
     Private Function AddLvItem(ByVal Drive As cTreeDrive, ByVal tvNode As TreeNode) As Boolean
 
         Dim strImage As String = LvImg.HDD
-        ' Drive types other than 3, 5 and 2 keep the HDD image.
+        ' Drive types other than Fixed, CDROM and Removable keep the HDD image.
         Select Case Drive.DriveType
-            Case 3
+            Case DriveType.Fixed
                 strImage = LvImg.HDD
-            Case 5
+            Case DriveType.CDROM
                 strImage = LvImg.CD
-            Case 2
+            Case DriveType.Removable
                 strImage = LvImg.FD
         End Select
         ' Precedence: ExcludeQuery overrides Broken, which overrides the drive type image.

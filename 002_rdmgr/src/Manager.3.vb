@@ -342,7 +342,6 @@ Partial Public Class Manager
                     ' its length before scanning.
                     treeDrive.DriveLetter = strDriveLetter
                     '挿入positionをsearch
-                    tvNodeInsertPosition = Nothing
                     tvNodeInsertPosition = SearchTvNodeDriveInsertPos(treeDrive, tvNodeParent)
 
                     If treeDrive.Mount Then
@@ -573,9 +572,9 @@ Partial Public Class Manager
         Dim treeDrive As cTreeDrive = DirectCast(tvNodeDrive.Tag, cTreeDrive)
         Dim nImage As Integer = TvImg.HDD
         Select Case treeDrive.DriveType
-            Case 5
+            Case DriveType.CDROM
                 nImage = TvImg.CD
-            Case 2
+            Case DriveType.Removable
                 nImage = TvImg.FD
         End Select
         If treeDrive.Broken Then

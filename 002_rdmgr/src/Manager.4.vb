@@ -17,12 +17,6 @@ Partial Public Class Manager
     'TreeNode型のフィールド
     Private g_tvNodeQueryRootTemp As TreeNode       '最新の検索 Root
 
-    'Integer型フィールド
-
-    'cListViewStatus 型のフィールド
-
-    'TreeNode型のフィールド
-
     'ListViewItem 型のフィールド
     Private g_lvItemHighLight As ListViewItem       'ハイライトされているフォルダとファイル
     ''' <summary>
@@ -62,7 +56,6 @@ Partial Public Class Manager
 
         'ドラッグされているデータの種類をチェックして、
         'TreeNode が含まれている場合はできるオペレーションを設定
-        Dim tvNodeDrop As TreeNode = Nothing
         If e.Data.GetDataPresent(GetType(ListView.SelectedListViewItemCollection)) Then
             If e.Effect <> DragDropEffects.None Then
                 'ドロップされたデータを取得する
@@ -208,7 +201,6 @@ Partial Public Class Manager
                     Dim bIsExist As Boolean = False
                     '自フォルダ以外の時処理する (同フォルダに移動しない...)
                     If Not tvNodeDrop Is Me.TreeView.SelectedNode Then
-                        Dim NewTvNode As TreeNode = Nothing
                         Dim tvn2 As TreeNode
                         'NewNodeがすでにあるときはしない (0:検索ない 1:検索あり)
                         For Each tvn2 In tvNodeDrop.Nodes
@@ -246,7 +238,6 @@ Partial Public Class Manager
                     '自フォルダ以外の時処理する (同フォルダに移動しない...)
                     If tvNodeDrop.Parent IsNot Me.TreeView.SelectedNode Then
                         'NewNodeがすでにあるときはしない (0:検索ない 1:検索あり)
-                        Dim NewTvNode As TreeNode = Nothing
                         Dim tvn2 As TreeNode
                         For Each tvn2 In tvNodeDrop.Parent.Nodes
                             If String.Compare(tvn2.Text, lvi.Text, StringComparison.CurrentCultureIgnoreCase) = 0 Then
@@ -708,10 +699,9 @@ Partial Public Class Manager
                     If _NumFiles > 0 Then
                         Dim _DataObj As DataObject = New DataObject(DataFormats.FileDrop, strPaths)
 
-                        Dim dragDropEffect As DragDropEffects
                         ' The drop target is only allowed to link, so this drag never moves or
                         ' deletes the source files.
-                        dragDropEffect = Me.ListView.DoDragDrop(_DataObj, DragDropEffects.Link)
+                        Me.ListView.DoDragDrop(_DataObj, DragDropEffects.Link)
                     End If
                 End If
             Case ListViewType.Queries
@@ -760,8 +750,7 @@ Partial Public Class Manager
 
                 If _NumFiles > 0 Then
                     Dim _DataObj As DataObject = New DataObject(DataFormats.FileDrop, strPaths)
-                    Dim dragDropEffect As DragDropEffects
-                    dragDropEffect = Me.ListView.DoDragDrop(_DataObj, DragDropEffects.Link)
+                    Me.ListView.DoDragDrop(_DataObj, DragDropEffects.Link)
                 End If
 
             Case ListViewType.Programs
@@ -770,7 +759,7 @@ Partial Public Class Manager
                 Dim _SelectedItems As ListView.SelectedListViewItemCollection = Me.ListView.SelectedItems
 
                 ' The reorder itself is done by ListView_DragDrop on this same list.
-                Dim dde As DragDropEffects = Me.ListView.DoDragDrop(_SelectedItems, DragDropEffects.Move)
+                Me.ListView.DoDragDrop(_SelectedItems, DragDropEffects.Move)
 
         End Select
 

@@ -5,16 +5,10 @@ Class Utility
     ''' "3.0GB".
     ''' </summary>
     Public Shared Function ExchangeUnit(ByVal nSize As Long) As String
-        Dim strRet As Object
+        Dim strRet As String
         Dim dKB As Double
 
-        Dim nSizeOrg As Long
-        nSizeOrg = nSize
-
-        strRet = "Byte"
-        dKB = 0
-        Dim nUnit As Long = 0
-        nUnit = 1
+        Dim nUnit As Long = 1
         dKB = nSize / (nUnit * 1024)
         If (dKB >= 1) Then
             nUnit = nUnit * 1024
@@ -24,15 +18,15 @@ Class Utility
                 dKB = nSize / (nUnit * 1024)
                 If (dKB > 1) Then
                     nUnit = nUnit * 1024
-                    strRet = Format((nSizeOrg / nUnit), "#,##0.0") & "GB"
+                    strRet = Format((nSize / nUnit), "#,##0.0") & "GB"
                 Else
-                    strRet = Format((nSizeOrg / nUnit), "#,##0") & "MB"
+                    strRet = Format((nSize / nUnit), "#,##0") & "MB"
                 End If
             Else
-                strRet = Format((nSizeOrg / nUnit), "#,##0") & "KB"
+                strRet = Format((nSize / nUnit), "#,##0") & "KB"
             End If
         Else
-            strRet = Format((nSizeOrg / nUnit), "#,##0") & "Byte"
+            strRet = Format((nSize / nUnit), "#,##0") & "Byte"
         End If
         Return strRet
     End Function

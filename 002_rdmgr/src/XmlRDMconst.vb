@@ -272,7 +272,7 @@ End Class
             m_strVolumeName = xmlNode.Attributes(XmlRDMconst.ATR_DRIVE_VOLUMENAME).Value.ToString
             m_strVolumeNumber = xmlNode.Attributes(XmlRDMconst.ATR_DRIVE_VOLUMENUMBER).Value.ToString
             ' Holds the System.IO.DriveType value as an integer, the same number the other
-            ' constructor takes from DriveInfo, so m_DriveTypeName maps either source.
+            ' constructor takes from DriveInfo, so GetDriveTypeName maps either source.
             m_nDriveType = CInt(xmlNode.Attributes(XmlRDMconst.ATR_DRIVE_DRIVETYPE).Value.ToString)
             m_nDiskSpace = CLng(xmlNode.Attributes(XmlRDMconst.ATR_DRIVE_DISKSPACE).Value.ToString)
             m_nFreeSpace = CLng(xmlNode.Attributes(XmlRDMconst.ATR_DRIVE_FREESPACE).Value.ToString)
@@ -324,8 +324,7 @@ End Class
             ' In the drive without VolumeName, DriveTypeName is used as a VolumeName.
             If strVolumeName Is Nothing OrElse strVolumeName.Length = 0 Then
                 ' A volume with no label gets its drive type's display name as the volume name.
-                ' m_DriveTypeName returns Object, hence the CStr.
-                strVolumeName = CStr(m_DriveTypeName(CInt(di.DriveType)))
+                strVolumeName = GetDriveTypeName(CInt(di.DriveType))
             End If
             m_strVolumeName = strVolumeName
             m_strVolumeNumber = CStr(mo.Properties("VolumeSerialNumber").Value)
@@ -442,20 +441,16 @@ End Class
                 Return (m_bError)
             End Get
         End Property
-        ''' <summary>
-        ''' m_DriveTypeName has no declared return type, so this property hands back its String as
-        ''' Object.
-        ''' </summary>
-        Public ReadOnly Property DriveTypeName()
+        Public ReadOnly Property DriveTypeName() As String
             Get
-                Return (m_DriveTypeName(m_nDriveType))
+                Return (GetDriveTypeName(m_nDriveType))
             End Get
         End Property
 
         '------------------------------------------------
         ' Private
         '------------------------------------------------
-        Private Function m_DriveTypeName(ByVal nDriveType As Integer)
+        Private Function GetDriveTypeName(ByVal nDriveType As Integer) As String
 
             Dim strDriveTypeName As String
 
@@ -509,11 +504,9 @@ End Class
             m_strFolderName = xmlNode.Attributes(XmlRDMconst.ATR_FOLDER_FOLDERNAME).Value.ToString
 
             m_nFolderAmount = 0
-            Dim strAmount As String
             ' FolderAmount is optional and stays 0 when the attribute is absent.
             Dim attrAmount As XmlNode = xmlNode.Attributes.GetNamedItem(XmlRDMconst.ATR_FOLDER_AMOUNT)
             If attrAmount IsNot Nothing Then
-                strAmount = xmlNode.Attributes(XmlRDMconst.ATR_FOLDER_AMOUNT).Value
                 m_nFolderAmount = CLng(attrAmount.Value.ToString)
             End If
 
