@@ -12,27 +12,27 @@ Public Class CommonClass
     Public Shared Sub UpdateAppConfig(ByVal strKey As String, ByVal value As Object)
 
 
-        Dim testAppConfigPath As String
+        Dim strAppConfigPath As String
         Dim assembly As System.Reflection.Assembly
         assembly = System.Reflection.Assembly.GetExecutingAssembly()
 
         ' The file sits beside the running assembly: C:\Tools\App.exe gives
         ' C:\Tools\App.exe.config.
-        testAppConfigPath = System.IO.Path.GetDirectoryName(assembly.Location) & "\" & assembly.GetName.Name & ".exe.config"
+        strAppConfigPath = System.IO.Path.GetDirectoryName(assembly.Location) & "\" & assembly.GetName.Name & ".exe.config"
 
 
-        Dim testAppConfigDocument As New XmlDocument
+        Dim appConfigDocument As New XmlDocument
         'load the specified application configuration file
-        testAppConfigDocument.Load(testAppConfigPath)
+        appConfigDocument.Load(strAppConfigPath)
 
         Dim appSettingsNode, settingNode As XmlNode
 
 
-        appSettingsNode = testAppConfigDocument.Item("configuration").Item("appSettings")
+        appSettingsNode = appConfigDocument.Item("configuration").Item("appSettings")
 
 
         'iterate through all the appSettings child nodes
-        For Each settingNode In testAppConfigDocument.Item("configuration").Item("appSettings")
+        For Each settingNode In appSettingsNode
             If settingNode.Name = "add" Then
 
                 If settingNode.Attributes.GetNamedItem("key").Value = strKey Then
@@ -44,7 +44,7 @@ Public Class CommonClass
         Next
 
         'save the updated appSettings node to the application configuration file
-        testAppConfigDocument.Save(testAppConfigPath)
+        appConfigDocument.Save(strAppConfigPath)
 
     End Sub
 
@@ -55,31 +55,31 @@ Public Class CommonClass
     Public Shared Sub AddAppConfig(ByVal strKey As String, ByVal value As Object)
 
 
-        Dim testAppConfigPath As String
+        Dim strAppConfigPath As String
         Dim assembly As System.Reflection.Assembly
         assembly = System.Reflection.Assembly.GetExecutingAssembly()
 
-        testAppConfigPath = System.IO.Path.GetDirectoryName(assembly.Location) & "\" & assembly.GetName.Name & ".exe.config"
+        strAppConfigPath = System.IO.Path.GetDirectoryName(assembly.Location) & "\" & assembly.GetName.Name & ".exe.config"
 
 
-        Dim testAppConfigDocument As New XmlDocument
+        Dim appConfigDocument As New XmlDocument
         'load the specified application configuration file
-        testAppConfigDocument.Load(testAppConfigPath)
+        appConfigDocument.Load(strAppConfigPath)
 
         Dim appSettingsNode As XmlNode
 
 
-        appSettingsNode = testAppConfigDocument.Item("configuration").Item("appSettings")
+        appSettingsNode = appConfigDocument.Item("configuration").Item("appSettings")
 
 
-        Dim xmlNewMenu As XmlElement
-        xmlNewMenu = testAppConfigDocument.CreateElement("add")
-        xmlNewMenu.SetAttribute("key", strKey)
-        xmlNewMenu.SetAttribute("value", value)
+        Dim xmlNewSetting As XmlElement
+        xmlNewSetting = appConfigDocument.CreateElement("add")
+        xmlNewSetting.SetAttribute("key", strKey)
+        xmlNewSetting.SetAttribute("value", value)
 
 
-        appSettingsNode.AppendChild(xmlNewMenu)
-        testAppConfigDocument.Save(testAppConfigPath)
+        appSettingsNode.AppendChild(xmlNewSetting)
+        appConfigDocument.Save(strAppConfigPath)
 
     End Sub
 

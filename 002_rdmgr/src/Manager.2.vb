@@ -82,7 +82,6 @@ Partial Public Class Manager
 
         Dim ListFiles As List(Of cTreeFile)
         Dim TreeDrive As cTreeDrive
-        Dim bMount As Boolean
 
         Dim tvNodeChild As TreeNode
 
@@ -127,7 +126,7 @@ Partial Public Class Manager
         ' No row is selected yet, so the selection size starts at zero.
         Me.ToolStripStatusLabel2.Text = "0Byte"
 
-        Return bMount
+        Return False
 
     End Function
 
@@ -707,7 +706,6 @@ Partial Public Class Manager
 
     Private Function SaveTSV(ByVal tvNodeParent As TreeNode, ByVal textFile As StreamWriter, ByVal strVolumeName As String) As Boolean
 
-        Dim strFileFullName As String
         Dim ListFiles As List(Of cTreeFile)
 
         Dim fileSize As Long
@@ -726,10 +724,6 @@ Partial Public Class Manager
                 ' folder under it, so each file line carries its drive's volume.
                 strVolumeName = TreeDrive.VolumeName
 
-            Else
-                Dim TreeFolder As cTreeFolder = CType(tvNodeChild.Tag, cTreeFolder)
-
-                strFileFullName = TreeFolder.FolderFullName
             End If
 
             ' Sub-folders are written before this node's own files, matching the order of the XML

@@ -706,8 +706,8 @@ End Class
         '------------------------------------------------
         ' Initial
         '------------------------------------------------
-        Public Sub New(ByVal RootName As String)
-            m_strFolderName = RootName
+        Public Sub New(ByVal FolderName As String)
+            m_strFolderName = FolderName
         End Sub
 
         '------------------------------------------------
