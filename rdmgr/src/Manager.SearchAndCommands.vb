@@ -742,7 +742,7 @@ EXIST_QUERY_WORD:
 
     End Sub
 
-    Private Sub ToolStripMenuExProgEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuExProgEdit.Click
+    Private Sub ToolStripMenuExtProgEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuExtProgEdit.Click
 
         If Me.ListView.SelectedItems.Count = 0 Then Exit Sub
 

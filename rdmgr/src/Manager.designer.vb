@@ -65,7 +65,7 @@ Partial Class Manager
         Me.ToolStripMenuExtProgAdd = New System.Windows.Forms.ToolStripMenuItem()
         Me.LvContextMenuStripExtProg = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.ToolStripMenuExtProgExec = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ToolStripMenuExProgEdit = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuExtProgEdit = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripMenuExtProgDel = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolTip = New System.Windows.Forms.ToolTip(Me.components)
         Me.MenuStrip.SuspendLayout()
@@ -250,10 +250,10 @@ Partial Class Manager
         '
         'LvContextMenuStripExtProg
         '
-        Me.LvContextMenuStripExtProg.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuExtProgExec, Me.ToolStripMenuExProgEdit, Me.ToolStripMenuExtProgDel})
+        Me.LvContextMenuStripExtProg.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuExtProgExec, Me.ToolStripMenuExtProgEdit, Me.ToolStripMenuExtProgDel})
         Me.LvContextMenuStripExtProg.Name = "LvContextMenuStripExtProg"
         Me.ToolStripMenuExtProgExec.Text = "実行"
-        Me.ToolStripMenuExProgEdit.Text = "編集..."
+        Me.ToolStripMenuExtProgEdit.Text = "編集..."
         Me.ToolStripMenuExtProgDel.Text = "削除"
         '
         'Manager

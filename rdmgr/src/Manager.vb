@@ -58,7 +58,7 @@ Partial Public Class Manager
     Friend WithEvents ToolStripMenuExtProgAdd As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents cbxPlugins As System.Windows.Forms.ComboBox
     Friend WithEvents LvContextMenuStripExtProg As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents ToolStripMenuExProgEdit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuExtProgEdit As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripMenuExtProgDel As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripMenuExtProgExec As System.Windows.Forms.ToolStripMenuItem
 

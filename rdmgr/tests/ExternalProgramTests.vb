@@ -53,7 +53,7 @@ Public Class ExternalProgramTests
                                           DirectCast(dlg, frmExtProgEditDlg).txbName.Text = "改名"
                                           DirectCast(dlg, frmExtProgEditDlg).OK_Button.PerformClick()
                                       End Sub)
-        form.ToolStripMenuExProgEdit.PerformClick()
+        form.ToolStripMenuExtProgEdit.PerformClick()
         Assert.Equal("改名", form.ListView.Items(2).Text)
         Assert.Equal(New String() {"一覧", "検索語", "改名"}, Programs(form))
 
